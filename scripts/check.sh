@@ -1,0 +1,27 @@
+#!/usr/bin/env bash
+# Installs what is missing, builds everything, and runs the tests against a throwaway
+# PostgreSQL cluster that it starts and stops itself. Ends with "N passed, N failed".
+set -e
+here=$(cd "$(dirname "$0")/.." && pwd)
+cd "$here"
+bash scripts/setup.sh
+dotnet build tests/Tests.vbproj -v q -nologo
+export FRMHANDY_PGPORT=${FRMHANDY_PGPORT:-55432}
+pgdir=$(mktemp -d /tmp/frmhandy-pg.XXXXXX)
+trap 'bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
+bash scripts/pg.sh "$pgdir" "$FRMHANDY_PGPORT"
+if [ -z "$DISPLAY" ]; then
+  Xvfb :$((FRMHANDY_PGPORT % 100 + 100)) -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
+  trap 'kill $xvfb 2>/dev/null; bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
+  export DISPLAY=:$((FRMHANDY_PGPORT % 100 + 100))
+fi
+out=$(mktemp)
+set +e
+(cd tests/bin/Debug/net48 && MONO_IOMAP=all mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe Tests.dll -noshadow) | tee "$out"
+set -e
+line=$(grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+' "$out" | tail -1)
+total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line")
+failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); skipped=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
+[ -n "$line" ] || { echo "0 passed, 1 failed"; exit 1; }
+echo "$((total - failed - skipped)) passed, $((failed + errors)) failed"
+[ "$((failed + errors))" = 0 ] && [ "$total" -gt 0 ]
