@@ -270,8 +270,8 @@ Public Class clsUriFile
         Dim sql As New StringBuilder
 
         Select Case gobjCommDB.Xml初期設定.XmlDB接続設定
-            Case ClsINI.SvrKbn.Svr_Oracle,
-                 ClsINI.SvrKbn.Max_Oraccle
+            Case clsCommDB.DBSetting.Oracle,
+                 clsCommDB.DBSetting.OracleManaged
                 '-------------------------------------------------------------------------------
                 'URTZM(売上(Master))
                 '-------------------------------------------------------------------------------
@@ -509,7 +509,7 @@ Public Class clsUriFile
 
             ' Same columns, filters and order as the Oracle branch, written with ANSI joins and
             ' ISNULL.
-            Case ClsINI.SvrKbn.Svr_MsSql
+            Case clsCommDB.DBSetting.SQLServer
                 '-------------------------------------------------------------------------------
                 'URTZM(売上(Master))
                 '-------------------------------------------------------------------------------
@@ -690,7 +690,7 @@ Public Class clsUriFile
                 sql.Append("    um.GYO ")
 
             ' Same as the SQL Server branch, with COALESCE in place of ISNULL.
-            Case ClsINI.SvrKbn.Svr_Postgres
+            Case clsCommDB.DBSetting.PostgreSQL
                 '-------------------------------------------------------------------------------
                 'URTZM(売上(Master))
                 '-------------------------------------------------------------------------------
@@ -887,8 +887,8 @@ Public Class clsUriFile
         Dim sql As New StringBuilder
 
         Select Case gobjCommDB.Xml初期設定.XmlDB接続設定
-            Case ClsINI.SvrKbn.Svr_Oracle,
-            ClsINI.SvrKbn.Max_Oraccle
+            Case clsCommDB.DBSetting.Oracle,
+            clsCommDB.DBSetting.OracleManaged
                 sql.Append("SELECT ")
                 sql.Append("    NVL(ut.DKUBN, 0) AS TENDER_CD, ")
                 sql.Append("    NVL(sn.NM, '') AS TENDER_NM, ")
@@ -921,7 +921,7 @@ Public Class clsUriFile
                 sql.Append("ORDER BY ")
                 sql.Append("    TENDER_CD ")
             ' Same result as the Oracle branch, written with an ANSI outer join.
-            Case ClsINI.SvrKbn.Svr_MsSql
+            Case clsCommDB.DBSetting.SQLServer
                 sql.Append("SELECT ")
                 sql.Append("    ISNULL(ut.DKUBN, 0) AS TENDER_CD, ")
                 sql.Append("    ISNULL(sn.NM, '') AS TENDER_NM, ")
@@ -949,7 +949,7 @@ Public Class clsUriFile
                 sql.Append("    ut.DKUBN, sn.NM ")
                 sql.Append("ORDER BY ")
                 sql.Append("    TENDER_CD ")
-            Case ClsINI.SvrKbn.Svr_Postgres
+            Case clsCommDB.DBSetting.PostgreSQL
                 sql.Append("SELECT ")
                 sql.Append("    COALESCE(ut.DKUBN, 0) AS TENDER_CD, ")
                 sql.Append("    COALESCE(sn.NM, '') AS TENDER_NM, ")

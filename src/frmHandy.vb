@@ -1724,8 +1724,8 @@ Public Class frmHandy
         FileClose(intFileNumS)
         FileClose(intFileNumT)
 
-        ' The original goes to the Recycle Bin rather than being deleted outright.
-        My.Computer.FileSystem.DeleteFile(strFileName_S, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+        ' The original is deleted outright; its copy already sits in Data_Bak.
+        My.Computer.FileSystem.DeleteFile(strFileName_S)
 
         Dim strOldFile As String
         ' The temp file takes the original name only when it has content.
@@ -1848,7 +1848,7 @@ Public Class frmHandy
                     gobjHandy.gudtData.intRESULT = 1
                 End If
                 If gblnAuto Then
-                    If gobjHandy.Insert(Nothing) <> 1 Then
+                    If gobjHandy.Insert() <> 1 Then
                         Write_Log("Syori_UriageHT", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
                     End If
                 End If
@@ -2052,7 +2052,7 @@ Public Class frmHandy
                 gobjHandy.gudtData.intRESULT = 3
                 gobjHandy.gudtData.strMemo = "ﾌｧｲﾙｻｲｽﾞ ｾﾞﾛ"
                 If gblnAuto Then
-                    If gobjHandy.Insert(Nothing) <> 1 Then
+                    If gobjHandy.Insert() <> 1 Then
                         Write_Log("ReMakeRecvFile", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
                     End If
                 End If
@@ -2073,7 +2073,7 @@ Public Class frmHandy
                 gobjHandy.gudtData.intRESULT = 3
                 gobjHandy.gudtData.strMemo = ex.Message
                 If gblnAuto Then
-                    If gobjHandy.Insert(Nothing) <> 1 Then
+                    If gobjHandy.Insert() <> 1 Then
                         Write_Log("ReMakeRecvFile", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
                     End If
                 End If
@@ -2094,7 +2094,7 @@ Err_Message:
         gobjHandy.gudtData.intRESULT = 3
         gobjHandy.gudtData.strMemo = "1行の桁数不正"
         If gblnAuto Then
-            If gobjHandy.Insert(Nothing) <> 1 Then
+            If gobjHandy.Insert() <> 1 Then
                 Write_Log("ReMakeRecvFile", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
             End If
         End If
@@ -2186,7 +2186,7 @@ Err_Message:
                 gobjHandy.gudtData.intRESULT = 3
                 gobjHandy.gudtData.strMemo = "ﾌｧｲﾙｻｲｽﾞ ｾﾞﾛ"
                 If gblnAuto Then
-                    If gobjHandy.Insert(Nothing) <> 1 Then
+                    If gobjHandy.Insert() <> 1 Then
                         Write_Log("ReMakeRecvFile", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
                     End If
                 End If
@@ -2205,7 +2205,7 @@ Err_Message:
                 gobjHandy.gudtData.intRESULT = 3
                 gobjHandy.gudtData.strMemo = ex.Message
                 If gblnAuto Then
-                    If gobjHandy.Insert(Nothing) <> 1 Then
+                    If gobjHandy.Insert() <> 1 Then
                         Write_Log("ReMakeRecvFile", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
                     End If
                 End If
@@ -2224,7 +2224,7 @@ Err_Message:
         gobjHandy.gudtData.intRESULT = 3
         gobjHandy.gudtData.strMemo = "1行の桁数不正"
         If gblnAuto Then
-            If gobjHandy.Insert(Nothing) <> 1 Then
+            If gobjHandy.Insert() <> 1 Then
                 Write_Log("ReMakeRecvFile", "■ HANDY_HISTORYﾃｰﾌﾞﾙ 書込失敗  ")
             End If
         End If

@@ -58,12 +58,12 @@ Module modFrmHandy
 #End Region
 #Region "メンテ構造体"
     Public gobjHACF As New mclsHACF
-    Public gobjTNATZ As New ClsTNAT
-    Public gobjIDOTZ As New ClsIDOT
-    Public gobjSITZ As New ClsSITZ
-    Public gobjURTZ As New ClsURTZ
-    Public gobjHACY As New ClsHACY
-    Public gobjTRTZ As New ClsTRTZ
+    Public gobjTNATZ As New clsTNAT.ClsTNAT
+    Public gobjIDOTZ As New clsIDOT.ClsIDOT
+    Public gobjSITZ As New clsSITZ.ClsSITZ
+    Public gobjURTZ As New clsURTZ.ClsURTZ
+    Public gobjHACY As New clsHACY.ClsHACY
+    Public gobjTRTZ As New clsTRTZ.ClsTRTZ
     Public gobjTENPO As New mclsTENPO
     Public gobjRegMF As New mclsREGMF
     Public gobjBumon As New mclsBUMON
@@ -1036,8 +1036,16 @@ Module modFrmHandy
         Next i
     End Function
 #End Region
+    ''' <summary>True when the connected database holds the table; unquoted names fold to lower case.</summary>
     Public Function CheckExistTable(ByVal strTableName As String) As Boolean
-        Return False
+        Using cmd As Common.DbCommand = gobjCommDB.CommConnection.CreateCommand()
+            cmd.CommandText = "SELECT COUNT(*) FROM information_schema.tables WHERE table_name = @name"
+            Dim prm As Common.DbParameter = cmd.CreateParameter()
+            prm.ParameterName = "name"
+            prm.Value = strTableName.ToLower()
+            cmd.Parameters.Add(prm)
+            Return CInt(cmd.ExecuteScalar()) > 0
+        End Using
     End Function
 #Region "テーブル構造体"
     ''' <summary>

@@ -1,6 +1,12 @@
 Imports VB = Microsoft.VisualBasic
 Module modSK_Tool
 
+    ''' <summary>Where a product's JAN is registered: the product master alone, or with its item number.</summary>
+    Public Enum SyohnFlag As Integer
+        Mast
+        MastAndHinab
+    End Enum
+
     ''' <summary>
     ''' The sequence number is added to 210000000000, so sequence 5 gives 210000000005 before the
     ''' check digit is appended. The function returns 0 when fncＪＡＮ_Chk_Add fails.

@@ -11,9 +11,9 @@ Module mod棚卸
     ''' Overwritten by every added row, so the store and slip ID of the last row added are the ones
     ''' saved.
     ''' </summary>
-    Private mudtKey As ClsTNAT.Data_Key
-    Private mlstM As New List(Of ClsTNAT.Data_M)
-    Private mlstBara As New List(Of ClsTNAT.Data_M)
+    Private mudtKey As clsTNAT.ClsTNAT.Data_Key
+    Private mlstM As New List(Of clsTNAT.ClsTNAT.Data_M)
+    Private mlstBara As New List(Of clsTNAT.ClsTNAT.Data_M)
     ''' <summary>
     ''' Gets an entry for every accepted row, including zero-quantity rows that are never stored as
     ''' lines, so those records are also flagged after a successful save.
@@ -33,7 +33,7 @@ Module mod棚卸
                                         intJAN_Flag As Integer, _
                                         intErrField As Integer) As Integer
 
-        Dim udtM As New ClsTNAT.Data_M
+        Dim udtM As New clsTNAT.ClsTNAT.Data_M
         Dim intRet As Integer
         Dim lngRecCount As Integer = 0
         Dim int区分 As Integer = 1
@@ -218,7 +218,7 @@ Module mod棚卸
     ''' <param name="udtM"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function fncAdd棚卸バラ(udtM As ClsTNAT.Data_M, _
+    Private Function fncAdd棚卸バラ(udtM As clsTNAT.ClsTNAT.Data_M, _
                                      udtSYOHN As clsSYOHN.mclsSYOHN.Data) As Integer
 
         Dim blnOne As Boolean = True
