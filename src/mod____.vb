@@ -826,6 +826,10 @@ Module mod売上共通
 
                 blnResult = gobjURTZ.FncURTZ_Insert_Syori(blnReadOnly)
                 If blnResult Then
+                    If gblnWriteCsv Then
+                        Dim objUriFile As New clsUriFile(gobjURTZ.mudtKey.intS_DATE, gstrCsvCopyDirectry)
+                        If objUriFile.Write(gobjURTZ.mudtKey) Then objUriFile.Copy()
+                    End If
                     ret = lstM.Count
                     strText = "○売上 書込成功。"
                     If gobjURTZ.mintM_udt_Max = 0 Then
