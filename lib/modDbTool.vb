@@ -106,14 +106,16 @@ Friend Module modDbTool
 
     ''' <summary>A record of type T whose column fields are filled from the row.</summary>
     Friend Function fncReadRecord(Of T)(ByVal row As Dictionary(Of String, Object)) As T
-        Dim objRecord As Object = Activator.CreateInstance(GetType(T))
+        ' Held As ValueType: VB copies a boxed structure held As Object each time it is passed, so
+        ' SetValue would fill a copy.
+        Dim objRecord As ValueType = CType(Activator.CreateInstance(GetType(T)), ValueType)
         For Each fi As FieldInfo In GetType(T).GetFields(BindingFlags.Public Or BindingFlags.Instance)
             Dim strCol As String = fncColumnOf(fi)
             Dim obj As Object = Nothing
             If strCol Is Nothing OrElse Not row.TryGetValue(strCol, obj) OrElse IsDBNull(obj) Then Continue For
             fi.SetValue(objRecord, Convert.ChangeType(obj, fi.FieldType))
         Next
-        Return CType(objRecord, T)
+        Return CType(CObj(objRecord), T)
     End Function
 
 End Module
