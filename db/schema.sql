@@ -662,6 +662,10 @@ CREATE TABLE SYOHN (
     HMAXSUU integer,
     IRISUU numeric,
     TANI integer,
+    -- TAXMF numbers for sales, the second sales rate and cost; 0 = the department's
+    TAXNO1 integer,
+    TAXNO2 integer,
+    TAXNO_D integer,
     PRIMARY KEY (KAISYA, TENPO, CD)
 );
 
@@ -675,6 +679,10 @@ CREATE TABLE BUMON (
     URITAX integer,
     GENKARITU numeric,
     SIZEKUBN integer,
+    -- TAXMF numbers for sales, the second sales rate and cost
+    TAXNO1 integer,
+    TAXNO2 integer,
+    TAXNO_D integer,
     PRIMARY KEY (KAISYA, CD)
 );
 
