@@ -340,6 +340,8 @@ CREATE TABLE SITZM (
     BUMONNM varchar,
     TAGKOSU numeric,
     SIRTAX integer,
+    ERR integer,
+    LABELNO integer,
     TNMTNO integer,
     PGMID varchar,
     SETDATE integer,
@@ -446,6 +448,7 @@ CREATE TABLE IDOTZ (
     HINKUBN2 integer,
     GENKA integer,
     PRES integer,
+    ERR integer,
     TEIKA numeric,
     NAME varchar,
     COLONAME varchar,
@@ -513,6 +516,7 @@ CREATE TABLE TNATZ (
     HINKUBN2 integer,
     GENKA integer,
     PRES integer,
+    TNAERR integer,
     NAME varchar,
     COLONAME varchar,
     SIZENAME varchar,
@@ -609,7 +613,8 @@ CREATE TABLE HACY (
     COLONAME varchar,
     SIZENAME varchar,
     NDATE integer,
-    KAISYA integer
+    KAISYA integer,
+    DELDATE integer
 );
 
 CREATE TABLE SYOHN (

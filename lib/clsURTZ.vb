@@ -183,7 +183,7 @@ Namespace clsURTZ
             Dim objExtra() As Object = {"KAISYA", mintKaisya, "SETDATE", CInt(dtNow.ToString("yyyyMMdd")), "HENDATE", 0, _
                                         "DELDATE", 0, "KOSDATE", CInt(dtNow.ToString("yyyyMMdd")), _
                                         "KOSTIME", CInt(dtNow.ToString("HHmmss")), "TNMTNO", mintTNMTNO, "PGMID", mstrPGMID}
-            Return fncInTransaction("FncURTZ_Insert_Syori", _
+            Return fncInTransaction(mobjConn, mobjcommDB, "clsURTZ.FncURTZ_Insert_Syori", _
                 Sub(objTran As DbTransaction)
                     If Not blnReadOnly Then
                         For i As Integer = 1 To mintM_udt_Max
@@ -231,7 +231,7 @@ Namespace clsURTZ
         ''' blnFlag has no effect (the program passes True).
         ''' </summary>
         Public Function FncURTZ_Delete_Syori(ByVal blnFlag As Boolean) As Boolean
-            Return fncInTransaction("FncURTZ_Delete_Syori", _
+            Return fncInTransaction(mobjConn, mobjcommDB, "clsURTZ.FncURTZ_Delete_Syori", _
                 Sub(objTran As DbTransaction)
                     For Each strTable As String In {"URTZM", "URTZT"}
                         Using cmd As DbCommand = fncCommand(mobjConn, objTran, "DELETE FROM " & strTable & fncKeyWhere(), fncKeyValues())
@@ -277,28 +277,6 @@ Namespace clsURTZ
         ''' <summary>Rows as a 1-based array of records (element 0 unused).</summary>
         Private Function fncRecords(Of T)(ByVal rows As IEnumerable(Of Dictionary(Of String, Object))) As T()
             Return New T() {Nothing}.Concat(rows.Select(Function(r) fncReadRecord(Of T)(r))).ToArray()
-        End Function
-
-        ''' <summary>
-        ''' Runs subWork in a transaction: committed when it completes, rolled back at the first
-        ''' failure (logged). True when committed.
-        ''' </summary>
-        Private Function fncInTransaction(ByVal strWhat As String, ByVal subWork As Action(Of DbTransaction)) As Boolean
-            Dim objTran As DbTransaction = Nothing
-            Try
-                objTran = mobjConn.BeginTransaction()
-                subWork(objTran)
-                objTran.Commit()
-                Return True
-            Catch ex As Exception
-                subLog(strWhat & " " & ex.Message)
-                Try
-                    If objTran IsNot Nothing Then objTran.Rollback()
-                Catch exRollback As Exception
-                    subLog(strWhat & " rollback " & exRollback.Message)
-                End Try
-                Return False
-            End Try
         End Function
 
         Private Sub subLog(ByVal strMsg As String)

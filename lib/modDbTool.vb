@@ -118,4 +118,47 @@ Friend Module modDbTool
         Return CType(CObj(objRecord), T)
     End Function
 
+    ''' <summary>
+    ''' The columns every slip row carries besides its records: company, staff, terminal number and
+    ''' program, set and changed today (SETDATE = HENDATE = KOSDATE, KOSTIME now) and not deleted.
+    ''' </summary>
+    Friend Function fncSlipColumns(ByVal intKaisya As Integer, ByVal lngTanto As Long, ByVal intTnmtno As Integer, ByVal strPgmid As String) As Object()
+        Dim dtNow As DateTime = DateTime.Now
+        Dim intDate As Integer = CInt(dtNow.ToString("yyyyMMdd"))
+        Return New Object() {"KAISYA", intKaisya, "TANTO", lngTanto, "TNMTNO", intTnmtno, "PGMID", strPgmid, _
+                             "SETDATE", intDate, "HENDATE", intDate, "KOSDATE", intDate, _
+                             "KOSTIME", CInt(dtNow.ToString("HHmmss")), "DELDATE", 0}
+    End Function
+
+    ''' <summary>
+    ''' Runs subWrite in one transaction: True when it committed. At the first failure it rolls back,
+    ''' logs through objLog (when there is one) and returns False.
+    ''' </summary>
+    Friend Function fncInTransaction(ByVal objConn As DbConnection, ByVal objLog As clsCommDB.mclsCommDB, ByVal strPGMID As String, ByVal subWrite As Action(Of DbTransaction)) As Boolean
+        Dim objTran As DbTransaction = Nothing
+        Try
+            objTran = objConn.BeginTransaction()
+            subWrite(objTran)
+            objTran.Commit()
+            Return True
+        Catch ex As Exception
+            Try
+                If objTran IsNot Nothing Then objTran.Rollback()
+            Catch exRollback As Exception
+            End Try
+            If objLog IsNot Nothing Then objLog.psbログ出力ERR_LOG(strPGMID, ex.Message, Nothing)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Inserts rows 1..intMax of udtLines (a slip's lines, element 0 unused) into strTable, each
+    ''' after the records of objHead (the slip key) and with the columns of objCols.
+    ''' </summary>
+    Friend Sub subInsertLines(ByVal objConn As DbConnection, ByVal objTran As DbTransaction, ByVal strTable As String, ByVal objHead As Object(), ByVal udtLines As Array, ByVal intMax As Integer, ByVal objCols As Object())
+        For i As Integer = 1 To intMax
+            fncInsertRecord(objConn, objTran, strTable, objHead.Concat(New Object() {udtLines.GetValue(i)}).ToArray(), objCols)
+        Next
+    End Sub
+
 End Module

@@ -5,6 +5,7 @@ set -e
 here=$(cd "$(dirname "$0")/.." && pwd)
 cd "$here"
 bash scripts/setup.sh
+dotnet build src/FrmHandyGARTERA.vbproj -v q -nologo
 dotnet build tests/Tests.vbproj -v q -nologo
 export FRMHANDY_PGPORT=${FRMHANDY_PGPORT:-55432}
 pgdir=$(mktemp -d /tmp/frmhandy-pg.XXXXXX)
