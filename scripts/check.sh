@@ -18,7 +18,9 @@ if [ -z "$DISPLAY" ]; then
 fi
 out=$(mktemp)
 set +e
-(cd tests/bin/Debug/net48 && MONO_IOMAP=all mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe Tests.dll -noshadow) | tee "$out"
+# The runner is copied beside the tests, so the program code they call finds its INI\ there.
+cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/* tests/bin/Debug/net48/
+(cd tests/bin/Debug/net48 && LANG=ja_JP.SJIS MONO_IOMAP=all mono xunit.console.exe Tests.dll -noshadow) | tee "$out"
 set -e
 line=$(grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+' "$out" | tail -1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line")

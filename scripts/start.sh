@@ -13,4 +13,4 @@ if [ -z "$DISPLAY" ]; then
   export DISPLAY=:90
 fi
 cd "$here/src/bin/Debug/net48"
-MONO_IOMAP=all mono FrmHandyGARTERA.exe "$@"
+LANG=ja_JP.SJIS MONO_IOMAP=all mono FrmHandyGARTERA.exe "$@"
