@@ -13,8 +13,10 @@ trap 'bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
 bash scripts/pg.sh "$pgdir" "$FRMHANDY_PGPORT"
 if [ -z "$DISPLAY" ]; then
   Xvfb :$((FRMHANDY_PGPORT % 100 + 100)) -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
-  trap 'kill $xvfb 2>/dev/null; bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
+  trap 'kill $xvfb 2>/dev/null || true; bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
   export DISPLAY=:$((FRMHANDY_PGPORT % 100 + 100))
+  # The first program run must not start before the screen takes connections.
+  for i in $(seq 50); do [ -S /tmp/.X11-unix/X${DISPLAY#:} ] && break; sleep 0.2; done
 fi
 out=$(mktemp)
 set +e

@@ -1307,9 +1307,9 @@ Public Class frmHandy
                             .mlngCD = CLng(strRowData(4))
                             ' strRowData is an array, so the caller sees these zeros too.
                             ' fncToDBfromHT rebuilds the line from it and writes it back into the
-                            ' receive file with the new flag.
-                            strRowData(12) = "0"
-                            strRowData(11) = "0"
+                            ' receive file with the new flag, so the fields keep their width.
+                            strRowData(12) = StrDup(Len(strRowData(12)), "0"c)
+                            strRowData(11) = StrDup(Len(strRowData(11)), "0"c)
                         End If
                     End With
 
@@ -2385,10 +2385,10 @@ Err_Message:
                         newRow("BARCODE2") = ""
                         newRow("HINMEI") = ""
 
-                        If Not String.IsNullOrWhiteSpace(strRowData(14)) Then newRow("URITAX") = strRowData(14)
-                        If Not String.IsNullOrWhiteSpace(strRowData(15)) Then newRow("YOBI") = strRowData(15)
-                        If Not String.IsNullOrWhiteSpace(strRowData(16)) Then newRow("BARCODE2") = strRowData(16)
-                        If Not String.IsNullOrWhiteSpace(strRowData(17)) Then newRow("HINMEI") = strRowData(17)
+                        If Len(strRowData(14)) > 0 Then newRow("URITAX") = strRowData(14)
+                        If Len(strRowData(15)) > 0 Then newRow("YOBI") = strRowData(15)
+                        If Len(strRowData(16)) > 0 Then newRow("BARCODE2") = strRowData(16)
+                        If Len(strRowData(17)) > 0 Then newRow("HINMEI") = strRowData(17)
 
                         intRows += 1
                         int棚卸以降コード = intRows
