@@ -12,7 +12,7 @@ pgdir=$(mktemp -d /tmp/frmhandy-pg.XXXXXX)
 trap 'bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
 bash scripts/pg.sh "$pgdir" "$FRMHANDY_PGPORT"
 if [ -z "$DISPLAY" ]; then
-  Xvfb :$((FRMHANDY_PGPORT % 100 + 100)) -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
+  Xvfb :$((FRMHANDY_PGPORT % 100 + 100)) -noreset -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
   trap 'kill $xvfb 2>/dev/null || true; bash scripts/pg.sh stop "$pgdir"; rm -rf "$pgdir"' EXIT
   export DISPLAY=:$((FRMHANDY_PGPORT % 100 + 100))
   # The first program run must not start before the screen takes connections.

@@ -150,6 +150,7 @@ Module mod返品Mate2
         End If
         '入力日 ﾌｫｰﾏｯﾄ取得 End
         mudtKey.intDENP = CInt(strRowData(3))  '伝票NO
+        mudtKey.intCYOUAI = intCyousai
         gobjSITZ.mlngTANTO = CLng(strRowData(8))           '担当者
         gobjSITZ.mintTNMTNO = CInt(strRowData(2))          '出荷No(取込№)
 
