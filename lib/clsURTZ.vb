@@ -268,10 +268,14 @@ Namespace clsURTZ
             End With
         End Function
 
-        ''' <summary>Writes one URTZM row; a line without its own clerk gets mlngTANTO.</summary>
+        ''' <summary>
+        ''' Writes one URTZM row; a line without its own clerk gets mlngTANTO. Its sales amounts
+        ''' (URKEN, URKES) also go into the line totals URKEI and URKEIS, which the sales CSV reads.
+        ''' </summary>
         Private Sub subInsertM(ByVal objTran As DbTransaction, ByVal udtM As Data_M, ByVal objExtra() As Object)
             If udtM.lngTANTO = 0 Then udtM.lngTANTO = mlngTANTO
-            fncInsertRecord(mobjConn, objTran, "URTZM", New Object() {mudtKey, udtM}, objExtra)
+            fncInsertRecord(mobjConn, objTran, "URTZM", New Object() {mudtKey, udtM}, _
+                objExtra.Concat(New Object() {"URKEI", udtM.decURKEN, "URKEIS", udtM.decURKES}).ToArray())
         End Sub
 
         ''' <summary>Rows as a 1-based array of records (element 0 unused).</summary>

@@ -13,4 +13,7 @@ if [ -z "$DISPLAY" ]; then
   export DISPLAY=:90
 fi
 cd "$here/src/bin/Debug/net48"
+# The sales CSV's working folder C:\MATE\CSV and its default pickup folder C:\CSV: under Mono
+# (MONO_IOMAP) their files are looked for in C:/MATE/CSV and C:/CSV below the program folder.
+mkdir -p C:/MATE/CSV C:/CSV
 LANG=ja_JP.SJIS MONO_IOMAP=all mono FrmHandyGARTERA.exe "$@"

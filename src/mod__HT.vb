@@ -72,7 +72,7 @@ Module mod売上HT
                         gint対象件数_売上 += 1
 
                         Call subSetFieldGoukei_準備回収最終(strLine, strFields) '合計行
-                        Call subSetGoukeiData(strFields, mlstT, False)
+                        Call subSetGoukeiData(strFields, mlstT, True)
 
                         '.Unit, CCD にて、同じ id_oyatg、id_kotus が存在すればDELETEする
                         mlstM.Clear()
