@@ -1575,13 +1575,13 @@ Public Class frmHandy
         Try
             ' Putのため再シーク
             Seek(gintFileNum, lngRecNum)
-            ' On success, kinds 90, 30, 31, 49 and 39 get C and are skipped on any later pass.
-            ' Kinds 20 and 92 keep the flag they had, and all other kinds get B. A negative result
-            ' gets E.
+            ' On success, kinds 90, 30, 31, 49, 39 and 92 get C and are skipped on any later pass.
+            ' Kind 20 keeps the flag it had (C from fnc発注処理), and all other kinds get B. A
+            ' negative result gets E.
             If intRet >= 0 Then
                 Select Case str1Line.Substring(0, 2)
-                    Case "20", "92"
-                    Case "90", "30", "31", "49", "39"
+                    Case "20"
+                    Case "90", "30", "31", "49", "39", "92"
                         FilePut(gintFileNum, "C" + str1Line, lngRecNum, True)
                     Case Else
                         FilePut(gintFileNum, "B" + str1Line, lngRecNum, True)

@@ -210,7 +210,7 @@ Module modToDB
         ' The temp file takes the source's name only when it has content. When it is empty it
         ' is left in place, and the source is still moved by subMoveToBackDir.
         If My.Computer.FileSystem.GetFileInfo(strDist).Length > 0 Then
-            My.Computer.FileSystem.RenameFile(strDist, strFileName_S)
+            My.Computer.FileSystem.RenameFile(strDist, My.Computer.FileSystem.GetFileInfo(strFileName_S).Name)
         End If
 
 
