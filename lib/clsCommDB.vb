@@ -28,7 +28,7 @@ Namespace clsCommDB
     ''' </summary>
     Public Class mclsCommDB
 
-        Public Const C_SETTING_FILE As String = "CommDB.xml"
+        Private Const C_SETTING_FILE As String = "CommDB.xml"
 
         ''' <summary>Settings read from INI\CommDB.xml by pfc共通開始.</summary>
         Public Class XmlInitSetting

@@ -54,10 +54,6 @@ Friend Module modDbTool
         Return CInt(fncDec(row, strCol))
     End Function
 
-    Friend Function fncLng(ByVal row As Dictionary(Of String, Object), ByVal strCol As String) As Long
-        Return CLng(fncDec(row, strCol))
-    End Function
-
     Friend Function fncDec(ByVal row As Dictionary(Of String, Object), ByVal strCol As String) As Decimal
         Dim obj As Object = Nothing
         If row.TryGetValue(strCol, obj) AndAlso Not IsDBNull(obj) Then Return CDec(obj)
