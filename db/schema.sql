@@ -614,7 +614,10 @@ CREATE TABLE HACY (
     SIZENAME varchar,
     NDATE integer,
     KAISYA integer,
-    DELDATE integer
+    DELDATE integer,
+    SIDATE integer,
+    SIDENP integer,
+    SIENDDATE integer
 );
 
 CREATE TABLE SYOHN (

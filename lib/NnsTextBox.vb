@@ -4,8 +4,9 @@ Imports System.Globalization
 Namespace NnsTextBox
 
     ''' <summary>
-    ''' TextBox of the input forms. In DATE mode with NnsExitCheck it checks the date on leaving and
-    ''' shows NnsMsg when it is not one; NnsSelAll selects all on entry; NnsNextFocus moves on with Enter.
+    ''' TextBox of the input forms. In DATE mode with NnsExitCheck it checks the date on leaving, puts
+    ''' a date typed in another form into NnsFormat and shows NnsMsg when it is not one; NnsSelAll
+    ''' selects all on entry; NnsNextFocus moves on with Enter.
     ''' </summary>
     Public Class NnsTextBox
         Inherits TextBox
@@ -61,7 +62,11 @@ Namespace NnsTextBox
                 Dim strFormat As String = If(String.IsNullOrEmpty(NnsFormat), "yyyy/MM/dd", NnsFormat)
                 Dim dtValue As DateTime
                 If Not DateTime.TryParseExact(Text, strFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, dtValue) Then
-                    MessageBox.Show(NnsMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    If DateTime.TryParse(Text, dtValue) Then
+                        Text = dtValue.ToString(strFormat, CultureInfo.InvariantCulture)
+                    Else
+                        MessageBox.Show(NnsMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    End If
                 End If
             End If
         End Sub

@@ -167,7 +167,8 @@ Namespace clsSITZ
         End Sub
 
         ''' <summary>
-        ''' Writes the header (key + mudtT), the lines and the components in one transaction. True
+        ''' Writes the header (key + mudtT), the lines and the components in one transaction, and
+        ''' records on the HACY order line a MATE 2 line names (intHGyo) what it received. True
         ''' when all were written; nothing is left behind otherwise.
         ''' </summary>
         Public Function FncSITZ_Insert_Syori() As Boolean
@@ -177,6 +178,12 @@ Namespace clsSITZ
                     fncInsertRecord(mobjConn, objTran, "SITZT", New Object() {mudtKey, mudtT}, objCols)
                     subInsertM(objTran, mudtM, mintM_udt_Max, objCols)
                     subInsertM(objTran, mudtMB, mintMB_udt_Max, objCols)
+                    For Each udtM As Data_M In mudtM.Skip(1).Take(mintM_udt_Max).Where(Function(m) m.intHGyo > 0)
+                        fncCommand(mobjConn, objTran, "UPDATE HACY SET SIKOSU = COALESCE(SIKOSU, 0) + @p0, SIDATE = @p1, SIDENP = @p2, SIENDDATE = @p3" & _
+                                   " WHERE KAISYA = @p4 AND S_DATE = @p5 AND TENPO = @p6 AND SIIRE = @p7 AND DENP = @p8 AND GYO = @p9", _
+                                   udtM.intHSIKosu, udtM.intHSIDate, udtM.intHSIDenp, udtM.intHSIENDDate, _
+                                   mintKaisya, udtM.intHSDate, udtM.intHTenpo, udtM.intHSiire, udtM.intHDenp, udtM.intHGyo).ExecuteNonQuery()
+                    Next
                 End Sub)
         End Function
 

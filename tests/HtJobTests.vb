@@ -208,6 +208,33 @@ Public Class HtJobTests
         Assert.Equal("CCC", Flags(strDir))
     End Sub
 
+    ''' <summary>
+    ''' XmlMATE 2: purchase lines (supplier 300, slip 1001) take the prices of their open HACY order line
+    ''' and record on it what was received; a second receipt of a finished order line is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub Mate2PurchaseIsMatchedToItsOrderLineWhichRecordsTheReceipt()
+        Dim objDB = Seed()
+        Exec(objDB, "INSERT INTO HACY (KAISYA, TENPO, KUBN, SIIRE, S_DATE, DENP, GYO, JAN, KOSU, SIKOSU, DELDATE, TAXKUBN, DKIN, DKINS, UKIN, UKINS) VALUES " & _
+                    "(1, 1, 1, 300, 20260101, 55, 1, " & JAN_A & ", 5, 0, 0, 1, 90, 99, 190, 209), (1, 1, 1, 300, 20260101, 55, 2, " & JAN_B & ", 2, 0, 0, 1, 40, 44, 70, 77)")
+        Dim strDir As String = MakeProgramDir()
+        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
+        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+        Dim fncLine = Function(strJan As String, strQty As String) HtLine("21", "1", "1", "1001", strJan, strQty, Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1")
+        PutHandyFile(strDir, "0001001_HT.dat", fncLine(JAN_A, "4"), fncLine(JAN_B, "2"))
+        RunProgram(strDir, "/auto=1")
+        Assert.Equal({JAN_A & "|4|90|190", JAN_B & "|2|40|70"}, Rows(objDB, "SELECT JAN, KOSU, DKIN, UKIN FROM SITZM WHERE KAISYA = 1 AND SIIRE = 300 AND DENP = 1001 ORDER BY GYO"))
+        Dim strToday As String = Today.ToString("yyyyMMdd")
+        Assert.Equal({"1|4|" & strToday & "|1001|0", "2|2|" & strToday & "|1001|" & strToday}, Rows(objDB, "SELECT GYO, SIKOSU, SIDATE, SIDENP, SIENDDATE FROM HACY WHERE KAISYA = 1 ORDER BY GYO"))
+        Assert.Equal("2/0/0", Counts(strDir))
+
+        PutHandyFile(strDir, "0001001_HT.dat", fncLine(JAN_B, "1"))
+        RunProgram(strDir, "/auto=1")
+        Assert.Equal(1L, Scalar(objDB, "SELECT count(*) FROM SITZM WHERE KAISYA = 1 AND JAN = " & JAN_B))
+        Assert.Equal(2D, Scalar(objDB, "SELECT SIKOSU FROM HACY WHERE KAISYA = 1 AND GYO = 2"))
+        Assert.EndsWith(",　／発注未登録 又は 仕入完了,本店, ", ErrLines(strDir).Single())
+    End Sub
+
     ''' <summary>SYSTM.TADENGYO is the line limit of a stocktake slip: 5 lines under limit 2 give 3 slips.</summary>
     <Fact>
     Public Sub StocktakeSlipBreaksAtTheLineLimit()

@@ -69,4 +69,22 @@ Public Class StartTests
         frm.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' The 処理日付 box on leaving: a date typed in another form is put into yyyy/MM/dd, which F5 reads;
+    ''' a text that is no date stays as typed once its warning is closed.
+    ''' </summary>
+    <Fact>
+    Public Sub ProcessingDateBoxPutsADateIntoItsFormatAndLeavesNoDateAsTyped()
+        Dim frm As New frmHandy
+        For Each strTyped As String() In {({"2026/1/5", "2026/01/05"}), ({"2026-12-14", "2026/12/14"}), ({"2026/13/45", "2026/13/45"})}
+            frm.NnsTxt処理日付.Text = strTyped(0)
+            Dim tmr As New Timer With {.Interval = 300, .Enabled = True}
+            AddHandler tmr.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+            frm.ValidateChildren()
+            tmr.Dispose()
+            Assert.Equal(strTyped(1), frm.NnsTxt処理日付.Text)
+        Next
+        frm.Dispose()
+    End Sub
+
 End Class
