@@ -219,7 +219,7 @@ Module mod廃棄
     ''' non-positive result of the set lookup.
     ''' </summary>
     Private Function fncAdd廃棄バラ(ByVal udtM As clsIDOT.ClsIDOT.Data_M, ByVal udtSYOHN As mclsSYOHN.Data) As Integer
-        Dim flg_First As Boolean = True
+        Dim flg_First As Boolean = False
         Dim isKEY As Boolean
         Dim intLoop As Integer
         Dim int_RET As Integer

@@ -204,9 +204,8 @@ Module mod前捌
                     If strRecType = "61" Then
                         '６１行－－－前捌合計行
                         Dim udtT As New clsHold.Data_T
-                        ' Only a total whose column 103 is "1" is written. Any other value leaves
-                        ' the details in mlstM, so the next slip's first detail fails the
-                        ' slip-number check in Set前捌明細.
+                        ' Only a total whose column 103 is "1" is written. Any other value drops
+                        ' the slip's details, so the next slip starts empty.
                         If str1Line.Substring(103, 1) = "1" Then
                             'メイン 前捌
                             strErrMsg = Set前捌合計(str1Line, mlstM, udtT)
@@ -222,6 +221,9 @@ Module mod前捌
                             Else
                                 Exit While
                             End If
+                        Else
+                            mlstM.Clear()
+                            mlstBara.Clear()
                         End If
                     End If
                 End While

@@ -392,6 +392,7 @@ Public Class clsHTTZM
 
         intRetcode = Write(sbSQL.ToString, oraTransaction)
 
+        Return intRetcode
     End Function
 
     ''' <summary>

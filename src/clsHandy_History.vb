@@ -87,7 +87,7 @@ Public Class clsHandy_History
         If gintHandyHisrtory = 1 Then
             ' A missing history gives 0, so the first line of a reception is 1; a failed read
             ' returns -1, giving 0.
-            NewNo = GetMaxGyo(gudtData.udtKey) + 1
+            NewNo = GetMaxGyo(gudtData.udtKey, dbTransaction) + 1
             Ret = Me.Insert(NewNo, dbTransaction)
         End If
         Return Ret
@@ -205,9 +205,9 @@ Public Class clsHandy_History
 
     ''' <summary>
     ''' Returns the highest GYO for the five key fields (GYO itself is ignored), 0 when no row
-    ''' matches and -1 when the query fails.
+    ''' matches and -1 when the query fails. Given a transaction, it reads inside it.
     ''' </summary>
-    Public Function GetMaxGyo(ByVal udtKey As Key) As Integer
+    Public Function GetMaxGyo(ByVal udtKey As Key, Optional dbTransaction As DbTransaction = Nothing) As Integer
         Dim strSQL As New Text.StringBuilder
         Dim intRet As Integer
         Dim dbReader As System.Data.Common.DbDataReader
@@ -226,7 +226,7 @@ Public Class clsHandy_History
         strSQL.AppendLine("   and RECEIVE_TIME = " & udtKey.intRECEIVE_TIME)
         strSQL.AppendLine(" order by GYO desc")
 
-        intRet = dbRead(strSQL.ToString, dbReader)
+        intRet = dbRead(strSQL.ToString, dbReader, dbTransaction)
 
         If intRet = 0 Then
             If dbReader.Read = True Then
@@ -244,7 +244,7 @@ Public Class clsHandy_History
     ''' <summary>
     ''' On 0 the caller gets an open reader it must close; on -1 the reader is Nothing.
     ''' </summary>
-    Public Function dbRead(ByVal strSQL As String, ByRef dbReader As System.Data.Common.DbDataReader) As Integer
+    Public Function dbRead(ByVal strSQL As String, ByRef dbReader As System.Data.Common.DbDataReader, Optional dbTransaction As DbTransaction = Nothing) As Integer
         Dim objCMD As System.Data.Common.DbCommand
         Dim intRet As Integer
 
@@ -256,6 +256,9 @@ Public Class clsHandy_History
             With objCMD
                 .CommandText = strSQL
                 .Connection = mobjCommDB.CommConnection
+                If Not dbTransaction Is Nothing Then
+                    objCMD.Transaction = dbTransaction
+                End If
             End With
 
             dbReader = objCMD.ExecuteReader()
@@ -267,6 +270,8 @@ Public Class clsHandy_History
             mobjCommDB.psbログ出力ERR_LOG("clsHANDY_HISTORY", ex.Message & "  SQL = " & strSQL, Nothing)
 
         End Try
+
+        objCMD.Dispose()
 
         Return intRet
     End Function

@@ -374,6 +374,8 @@ Public Class clsHold
 
         End Try
 
+        ObjDBCmd.Dispose()
+
         Return intRtn
     End Function
 

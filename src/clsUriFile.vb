@@ -239,7 +239,8 @@ Public Class clsUriFile
                     Next
                 End If
 
-                lstCsv.Add(String.Join(",", line))
+                ' A field holding a comma, quote or line break is quoted, its quotes doubled.
+                lstCsv.Add(String.Join(",", line.Select(Function(v) If(Convert.ToString(v).IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0, Convert.ToString(v), """" & Convert.ToString(v).Replace("""", """""") & """"))))
 
                 ' AppendAllLines creates the file when it does not exist yet, so the first export
                 ' of a day needs no overwrite.

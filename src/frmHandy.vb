@@ -169,7 +169,7 @@ Public Class frmHandy
             .btn実行.Visible = True
             ' Without 掛率 entry, or in auto runs, the file grid is hidden and everything below it
             ' moves up by dif, the height above 550. Example: a height of 720 gives dif 170.
-            If gint掛率処理 = 0 Or gblnAuto Then
+            If gint掛率処理 = 0 Or ParseCommandLineArgs("/auto") = "1" Then
                 dif = Me.Height - 550
                 pnlGrid.Visible = False
                 Panel1.Top = Panel1.Top - dif

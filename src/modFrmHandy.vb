@@ -533,6 +533,9 @@ Module modFrmHandy
             .mudtSNAME(0).mlngSUB = 127    'Packタイプ
 
             gintPackType = 0
+            If .fncその他名_get Then
+                gintPackType = CInt(.mudtSNAME(0).mdecVALUE1)
+            End If
             gintRound仕入_原価 = 0
             gintRound仕入_売価 = 0
             '2014/01/10
@@ -844,7 +847,7 @@ Module modFrmHandy
 
         ''  更新処理の実行
 
-        Dim iDbComm As System.Data.Common.DbCommand
+        Dim iDbComm As System.Data.Common.DbCommand = Nothing
         Dim lngRet As Integer = 0
 
         ' SqlCommand オブジェクトの生成
@@ -860,6 +863,8 @@ Module modFrmHandy
             Write_Log("ExecuteNonQuery", "■SqlExecute Failure" & "  SQL = " & strSQL & "  " & ex.Message)
             ' The full SQL text goes into the log along with the error message.
             Return (-1)
+        Finally
+            If Not iDbComm Is Nothing Then iDbComm.Dispose()
         End Try
 
         Return lngRet

@@ -36,7 +36,7 @@ Module modHandyMyTool
 
         objTaxInfo = gobjTaxmf.GetTaxInfo(intTaxCD, intDate) '20220919Upd
         If objTaxInfo IsNot Nothing Then
-            fncGet税込額 = gobj共通TAX.GetPriceWithTax(dec税抜額, objTaxInfo.RITU, 0, gint端数処理) 'Upd 20220919 '0 は 取り敢えず内税扱い
+            fncGet税込額 = gobj共通TAX.GetPriceWithTax(dec税抜額, objTaxInfo.RITU, 0, int端数処理) 'Upd 20220919 '0 は 取り敢えず内税扱い
         Else
             ' The message box is skipped when gblnAuto is set; the log entry is always written.
             Dim strErrMsg As String = "▲税率の取得失敗。 税ｺｰﾄﾞ = " & intTaxCD.ToString
@@ -73,7 +73,7 @@ Module modHandyMyTool
 
         objTaxInfo = gobjTaxmf.GetTaxInfo(intTaxCD, intDate) '20220919Upd
         If objTaxInfo IsNot Nothing Then
-            fncGet税抜額 = gobj共通TAX.GetPriceWithoutTax(dec税込額, objTaxInfo.RITU, 0, gint端数処理) 'Upd 20220919  '0 は 取り敢えず内税扱い
+            fncGet税抜額 = gobj共通TAX.GetPriceWithoutTax(dec税込額, objTaxInfo.RITU, 0, int端数処理) 'Upd 20220919  '0 は 取り敢えず内税扱い
         Else
             Dim strErrMsg As String = "▲税率の取得失敗。 税ｺｰﾄﾞ = " & intTaxCD.ToString
             If gblnAuto = False Then

@@ -109,9 +109,9 @@ Module modToDB
                 stromsg = "数量が数値でない " & strRowData(5)
             End If
         End If
-        ' Field 6 is read as yyMMdd and turned into 20yy/MM/dd. This runs even after an
-        ' earlier failure, so a value shorter than 4 characters throws here.
-        Dim strDate As String = "20" & strRowData(6).Insert(2, "/").Insert(5, "/")
+        ' Field 6 is read as yyMMdd and turned into 20yy/MM/dd. A value shorter than 4 characters
+        ' is padded first, so it fails the date check instead of throwing.
+        Dim strDate As String = "20" & strRowData(6).PadRight(4).Insert(2, "/").Insert(5, "/")
         If stromsg = "" Then
             If Not IsDate(strDate) Then
                 stromsg = "日付の値が不正 " & strRowData(6)
@@ -185,9 +185,9 @@ Module modToDB
         Do Until EOF(intFileNumberS)
             strRec = LineInput(intFileNumberS) '共通 第１バイト A 特殊な変更B
             If blnMode Then ' 変更用 ; 'A追加ならｳﾜﾐｼﾞ ｱﾄﾞﾀﾞｲｱﾙｺｰﾄﾞ 行頭の連番を抜き出す
-                ' A line that starts with a digit gets "A" put in front; other lines are
-                ' copied unchanged. An empty line throws at Substring.
-                If IsNumeric(strRec.Substring(0, 1)) Then
+                ' A line that starts with a digit gets "A" put in front; other lines, an empty
+                ' one too, are copied unchanged.
+                If IsNumeric(Left(strRec, 1)) Then
                     'v11 B Code is number begining 
                     PrintLine(intFileNumberT, "A" & strRec)
                 Else
@@ -195,7 +195,7 @@ Module modToDB
                 End If
             Else 'ｱﾄﾞﾀﾞｲｱﾙｺｰﾄﾞ / 数値以外はtemp へ書き込む  
                 'v11 B Code is Delete only old format  
-                If strRec.Substring(0, 1) = "A" Or strRec.Substring(0, 1) = "B" Then
+                If Left(strRec, 1) = "A" Or Left(strRec, 1) = "B" Then
                     PrintLine(intFileNumberT, strRec)
                 End If
 

@@ -221,7 +221,7 @@ Module mod棚卸
     Private Function fncAdd棚卸バラ(udtM As clsTNAT.ClsTNAT.Data_M, _
                                      udtSYOHN As clsSYOHN.mclsSYOHN.Data) As Integer
 
-        Dim blnOne As Boolean = True
+        Dim blnOne As Boolean = False
         Dim blnRec As Boolean
         Dim intCnt As Integer = 0
         Dim udtB As New clsTNAT.ClsTNAT.Data_M
@@ -249,7 +249,7 @@ Module mod棚卸
         For intCnt = 1 To intRowCnt
 
             ' Cleared first so values from the previous component do not carry into this one. If
-            ' the lookup fails, the component is built from the cleared fields.
+            ' the lookup fails, -1 is returned and no line is built for the component.
             gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN.mudtSYOHN(0)
 

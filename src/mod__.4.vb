@@ -260,7 +260,7 @@ Module mod移動
 		Dim blnRet As Boolean
 		Dim int禁止フラグ As Integer
 		Dim int重複フラグ As Integer
-		Dim blnFirst As Boolean = True
+		Dim blnFirst As Boolean = False
 
 		gobjSETMF.mintKaisya = udtSYOHN.mintKAISYA
 		gobjSETMF.mintTenpo = udtSYOHN.mintTENPO

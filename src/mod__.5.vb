@@ -276,7 +276,7 @@ Module mod返品
     ''' negative result from fncGetAll is returned unchanged.
     ''' </summary>
     Private Function fncAdd返品バラ(udtM As Data_M, udtSYOHN As Data) As Integer
-        Dim blnMaster As Boolean = True
+        Dim blnMaster As Boolean = False
         Dim blnFound As Boolean
         Dim udtMB As Data_M = Nothing
         Dim j As Integer = 0

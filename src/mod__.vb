@@ -322,7 +322,7 @@ Module mod仕入
 
         Dim RetSETMF As Integer
         Dim blnRetSYOHN As Boolean
-        Dim BaraRed As Boolean = True
+        Dim BaraRed As Boolean = False
 
         '******************************
         '明細情報 Key＆Data Mapping

@@ -736,6 +736,7 @@ Module mod売上HT
         Dim bln101_Exists As Boolean = False
         For Each r As clsURTZ.ClsURTZ.Data_T In mlstT
             If r.intDKUBN = 101 Then
+                bln101_Exists = True
                 ec101_DMSI += r.DecDATA3
                 ec101_Taish += r.DecDATA4
                 ec101_Hikii += r.DecDATA7

@@ -349,7 +349,7 @@ Module mod返品Mate2
     ''' <returns>0=対象無し、1以上=件数、0>エラー</returns>
     Private Function fncAdd返品バラ(udtM As clsSITZ.ClsSITZ.Data_M, udtSYOHN As clsSYOHN.mclsSYOHN.Data) As Integer
 
-        Dim blnOK As Boolean = True
+        Dim blnOK As Boolean = False
         Dim blnRet As Boolean
         Dim intSETMFCount As Integer = Nothing
         Dim intSETMFNow As Integer = Nothing
@@ -498,7 +498,8 @@ Module mod返品Mate2
                 udtB.intCOLOR_N = gobjSYOHN.mudtSYOHN(0).mintCOLOR_N
                 udtB.intHINBAN_Flag = 0
                 ' The name comes from the hinban master only when maker and hinban are both set;
-                ' otherwise strNAME is left unchanged.
+                ' otherwise it stays empty.
+                udtB.strNAME = ""
                 If udtB.intMAKER <> 0 And Trim(udtB.strHINBAN) <> "" Then
                     gobjHinban.mintKAISYA = gintNowKaisya
                     gobjHinban.mintMAKER = udtB.intMAKER

@@ -625,7 +625,7 @@ Module mod仕入Mate2
     ' 戻り値：INTEGER
     '================================================================================
     Private Function fncAdd仕入バラ2(ByVal udtM As clsSITZ.ClsSITZ.Data_M, ByVal udtSYOHN As clsSYOHN.mclsSYOHN.Data) As Integer
-        Dim blnSyohn As Boolean = True '商品マスターレコード有り
+        Dim blnSyohn As Boolean = False '商品マスターレコード有り
         Dim blnRet As Boolean
         Dim intUnLock As Integer = 0
         Dim intRecordCnt As Integer
@@ -761,6 +761,7 @@ Module mod仕入Mate2
                 udtMB.decTAGKOSU = 0
                 udtMB.intTAG_Flag = 0
                 udtMB.intHINBAN_Flag = 0
+                udtMB.strNAME = ""
                 If udtMB.intMAKER <> 0 And Trim(udtMB.strHINBAN) <> "" Then
                     gobjHinban.mintKAISYA = gintNowKaisya
                     gobjHinban.mintMAKER = udtMB.intMAKER

@@ -14,9 +14,8 @@ Module mod棚番号
         Dim strSQL As String
         Dim strFrom As String = ""
 
-        ' Only column 2 is checked here. Columns 1, 3 and 4 must be numeric, because CInt and CLng
-        ' throw on other text.
-        If Not IsNumeric(strRowData(2)) Then
+        ' Columns 1 to 4 must be numeric, because CInt and CLng throw on other text.
+        If Not IsNumeric(strRowData(2)) OrElse Not IsNumeric(strRowData(1)) OrElse Not IsNumeric(strRowData(3)) OrElse Not IsNumeric(strRowData(4)) Then
             intRet = -2
             Write_Log("棚番号", "TNMTNO不正")
             Return intRet

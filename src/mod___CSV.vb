@@ -416,7 +416,7 @@ exit_proc:
         Dim dblTAXSUM As Decimal
         Dim karizei() As Decimal = {0, 0, 0, 0, 0, 0}
         Dim hontaika() As Decimal = {0, 0, 0, 0, 0, 0}
-        Dim ritu() As Decimal = {0, 0, 0, 0, 0, 0}
+        Dim ritu() As Decimal = {-1, -1, -1, -1, -1, -1}
         Dim HolBi_CD As String = ""
 
         Set前捌合計_CSV = ""
@@ -431,10 +431,10 @@ exit_proc:
                 If itm.intTAX_KUBN = 0 Then
                     '内税
                     intURKEI = intURKEI + itm.intURKEI
-                    ' At most six distinct rates are grouped; a line whose rate finds no slot adds
-                    ' no tax.
+                    ' At most six distinct rates are grouped, -1 marking a free slot, so rate 0 keeps
+                    ' its own; a line whose rate finds no slot adds no tax.
                     For i = 0 To ritu.Length - 1
-                        If ritu(i) = 0 Or ritu(i) = CDec(itm.intTAX_RITU) Then
+                        If ritu(i) = -1 Or ritu(i) = CDec(itm.intTAX_RITU) Then
                             ritu(i) = CDec(itm.intTAX_RITU)
                             hontaika(i) += CDec(itm.intURKEI)
                             Exit For

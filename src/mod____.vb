@@ -15,6 +15,7 @@ Module mod売上共通
         ' appends it to lstM. A JAN of 0 means a department-only line, costed from the
         ' department's margin. Any other JAN means a product line filled from the product master.
         Dim blnResult As Boolean
+        Dim blnName As Boolean
         Dim udtM As New clsURTZ.ClsURTZ.Data_M
         Dim lngJan As Long
         Dim strText As String
@@ -232,8 +233,8 @@ Module mod売上共通
                         .mintMain = 8
                         .mlngSub = gobjSYOHN.mudtSYOHN(0).mintCOLONO
                     End With
-                    blnResult = gobjSName.fncSname_Check()
-                    If blnResult Then
+                    blnName = gobjSName.fncSname_Check()
+                    If blnName Then
                         .strCOLONAME = "" & gobjSName.mstrSname_Name
                     End If
 
@@ -254,8 +255,8 @@ Module mod売上共通
                         .mintMain = 6
                         .mlngSub = gobjSYOHN.mudtSYOHN(0).mintSIZENO
                     End With
-                    blnResult = gobjSName.fncSname_Check()
-                    If blnResult Then
+                    blnName = gobjSName.fncSname_Check()
+                    If blnName Then
                         .strSIZENAME = "" & gobjSName.mstrSname_Name
                     End If
 

@@ -52,6 +52,15 @@ Public Class AutoRunFixture
         ' 192.168.0.12 holds two held-goods files; Sub1 is no IP folder.
         Put("192.168.0.12", "0012003_MaeSend.dat", HoldDetail(70, 1, 4909876543213, 1, 120, 0), HoldTotal(70, 120, "0000128"))
         Put("192.168.0.12", "0012003_2MaeSend.dat", HoldDetail(71, 1, 4909876543213, 1, 120, 0), HoldTotal(71, 120, "0000129"))
+        ' 192.168.0.13: held slip 90 closes with a total whose flag is not 1, then slip 91; a register
+        ' CSV whose slip 48 has a tax-free line and a line at 10 %, both of tax class 0.
+        Put("192.168.0.13", "0012003_MaeSend.dat", HoldDetail(90, 1, 4909876543213, 1, 120, 0), HoldTotal(90, 120, "0000131").Remove(103, 1).Insert(103, "0"),
+            HoldDetail(91, 1, 4909876543213, 1, 120, 0), HoldTotal(91, 120, "0000132"))
+        Stamp("192.168.0.13\0012003_MaeSend.dat", 14)
+        Put("192.168.0.13", "TABURIA_0001.csv",
+            "60,12,3,48,1,4909876543213,0,2,10,1,100,0,20250520,7,0,0,101600,1,0,0,0,0,1,1,緑茶",
+            "60,12,3,48,2,4901234567894,0,2,10,1,200,10,20250520,7,0,0,101600,1,0,0,0,0,1,1,ポテトチップス")
+        Stamp("192.168.0.13\TABURIA_0001.csv", 14)
         Put("Sub1", "0012003_MaeSend.dat", HoldDetail(80, 1, 4909876543213, 1, 120, 0), HoldTotal(80, 120, "0000130"))
 
         RunProgram(Dir, "/auto=1")
@@ -151,6 +160,18 @@ Public Class AutoRunTests
             " FROM HOLDTZM m WHERE KAISYA = 1 AND DENP IN (46, 47) AND HOLDCD = (SELECT HOLDCD FROM HOLDTZT t WHERE t.KAISYA = 1 AND t.DENP = m.DENP)"))
         Assert.Empty(F.FilesIn("192.168.0.10").Where(Function(f) f.ToUpper().Contains("TABURIA")))
         Assert.Single(F.FilesIn("192.168.0.10\Data_Bak").Where(Function(f) f.EndsWith("TABURIA.CSV")))
+    End Sub
+
+    <Fact>
+    Public Sub AHeldTotalNotFlaggedOneDropsItsSlipAndTheNextSlipIsStored()
+        Assert.Equal("91", Rows("SELECT string_agg(DENP::text, '|') FROM HOLDTZT WHERE KAISYA = 1 AND DENP IN (90, 91)"))
+        Assert.Equal("1/2/2/即時 前捌 ", Rows("SELECT string_agg(RESULT || '/' || MAESABA_M || '/' || MAESABA_D || '/' || MEMO, '|') FROM HANDY_HISTORY WHERE KAISYA = 1 AND RECEIVE_FILE = '0012003_MaeSend.dat' AND RECEIVE_TIME = 142030"))
+    End Sub
+
+    ''' <summary>Tax of a CSV slip is taken per rate on the summed net: the tax-free line adds no tax.</summary>
+    <Fact>
+    Public Sub TaxFreeLineOfACsvSlipIsNotTaxedAtTheRateOfTheNextLine()
+        Assert.Equal("2/2/320", Rows("SELECT TOTAL_GYO || '/' || TOTAL_KOSU || '/' || TOTAL_URKEI FROM HOLDTZT WHERE KAISYA = 1 AND DENP = 48"))
     End Sub
 
     <Fact>

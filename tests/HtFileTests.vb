@@ -198,4 +198,14 @@ Public Class HtFileTests
         Assert.Contains("対象件数=3    不正件数=0    書込失敗件数=0", LogText(strDir))
     End Sub
 
+    ''' <summary>Pack type 1 (option 127): a packed line counts one for its JAN, whatever the quantities.</summary>
+    <Fact>
+    Public Sub PackTypeOneCountsAPackedJanAsOne()
+        Dim strDir As String = Prepare("122, 1, 0", "127, 1, 0")
+        RunHt(strDir, HtLine("10", "1", "1", "5", "4901234567894", "2", "250110", "101800", "7"),
+                      HtLine("10", "1", "1", "5", "4901234567894", "3", "250110", "101900", "7"))
+
+        Assert.Equal({"4901234567894|1"}, TnatzRows("JAN, KOSU"))
+    End Sub
+
 End Class

@@ -12,6 +12,7 @@ Public Class HtJobTests
     Private Const JAN_B As String = "4901234567801"
     Private Const JAN_SET As String = "4901234567818"   ' a set: 2 × A + 1 × B
     Private Const JAN_NONE As String = "4999999999999"  ' in no master
+    Private Const JAN_SET2 As String = "4901234567825"  ' a set: 1 × A + 1 × JAN_NONE
     Private ReadOnly SJIS As Text.Encoding = Text.Encoding.GetEncoding("Shift_JIS")
 
     ''' <summary>Company 1 with stores 1 and 2, department 10, supplier 300, products A, B and the set.</summary>
@@ -233,6 +234,38 @@ Public Class HtJobTests
         Assert.Equal(1L, Scalar(objDB, "SELECT count(*) FROM SITZM WHERE KAISYA = 1 AND JAN = " & JAN_B))
         Assert.Equal(2D, Scalar(objDB, "SELECT SIKOSU FROM HACY WHERE KAISYA = 1 AND GYO = 2"))
         Assert.EndsWith(",　／発注未登録 又は 仕入完了,本店, ", ErrLines(strDir).Single())
+    End Sub
+
+    ''' <summary>
+    ''' A set whose part is in no product master: stocktake keeps the set as a plain line, transfer,
+    ''' disposal, and the MATE 2 purchase (option 95) and return report it as バラ商品未登録; no line of
+    ''' the missing part is written.
+    ''' </summary>
+    <Fact>
+    Public Sub ASetWithAPartMissingFromTheMasterWritesNoLineForThePart()
+        Dim fncSeed = Function()
+                          Dim objSeeded = Seed()
+                          Exec(objSeeded, "INSERT INTO SYOHN (KAISYA, TENPO, CD, NM, SETKUB, SIIRE, BUMON, SIRTAX, URITAX, DKIN, DKINS, UKIN, UKINS, DELDATE, TANABAN) VALUES " & _
+                                          "(1, 1, " & JAN_SET2 & ", 'セットT', 1, 300, 10, 1, 1, 150, 165, 250, 275, 0, 0)")
+                          Exec(objSeeded, "INSERT INTO SETMF VALUES (1, 1, " & JAN_SET2 & ", 1, " & JAN_A & ", 1, 90, 99, 180, 198), (1, 1, " & JAN_SET2 & ", 2, " & JAN_NONE & ", 1, 60, 66, 70, 77)")
+                          Return objSeeded
+                      End Function
+        Dim objDB = fncSeed()
+        Dim strDir = RunHt(Nothing, Nothing, Ht("10", "5", JAN_SET2, "1"), Ht("40", "00010002", JAN_SET2, "1"), Ht("91", "0", JAN_SET2, "1"))
+        Assert.Equal({"0|0|" & JAN_SET2, "0|1|" & JAN_A}, Rows(objDB, "SELECT MKUBN, BGYO, JAN FROM TNATZ WHERE KAISYA = 1 ORDER BY BGYO"))
+        Assert.Equal({"1|0|" & JAN_SET2, "1|1|" & JAN_A, "11|0|" & JAN_SET2, "11|1|" & JAN_A}, Rows(objDB, "SELECT KUBN, BGYO, JAN FROM IDOTZ WHERE KAISYA = 1 ORDER BY KUBN, BGYO"))
+        Assert.Equal(2, ErrLines(strDir).Count(Function(s) s.Contains("　／バラ商品未登録")))
+
+        objDB = fncSeed()
+        Exec(objDB, "INSERT INTO SNAME (KAISYA, MAIN, SUB, VALUE1) VALUES (1, 999, 95, 1)")
+        strDir = MakeProgramDir()
+        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
+        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+        PutHandyFile(strDir, "0001001_HT.dat", HtLine("21", "1", "1", "1001", JAN_SET2, "1", Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1"), _
+                                              HtLine("50", "1", "1", "1002", JAN_SET2, "1", Today.ToString("yyMMdd"), "093100", "7", "300", "0", "0", "0", "0", "1"))
+        RunProgram(strDir, "/auto=1")
+        Assert.Equal(0L, Scalar(objDB, "SELECT count(*) FROM SITZM WHERE KAISYA = 1 AND JAN = " & JAN_NONE))
+        Assert.Equal(2, ErrLines(strDir).Count(Function(s) s.Contains("　／バラ商品未登録")))
     End Sub
 
     ''' <summary>SYSTM.TADENGYO is the line limit of a stocktake slip: 5 lines under limit 2 give 3 slips.</summary>

@@ -135,6 +135,7 @@ Public Class SalesTests
         Exec(objDB, "INSERT INTO SNAME (KAISYA, MAIN, SUB, NM, VALUE1, NM2) VALUES (1, 999, 291, '', 1, ''), (1, 999, 73, '', 1, '')," & _
                     " (1, 999, 230, '', 0, '" & strPickup & "'), (1, 7, 1, '現金', 0, '')")
         Exec(objDB, "INSERT INTO EOSCD (KAISYA, TENPO, JAN, EOSCD) VALUES (1, 1, " & PEN & ", 777001), (1, 1, " & PEN & ", 777001)")
+        Exec(objDB, "UPDATE SYOHN SET NM = 'ノート,A5' WHERE KAISYA = 1 AND CD = " & NOTE)
         Directory.CreateDirectory(Path.Combine(strDir, "C:", "MATE", "CSV"))
         PutHandyFile(strDir, "0001002_a_Uri.dat", TwoSlips())
 
@@ -147,12 +148,51 @@ Public Class SalesTests
             strHead & "11,売上,0,7,1," & PEN & ",777001,0,10,ペン,2,,330,0,660,600,,1,現金,",
             strHead & "11,売上,0,7,2," & SETITEM & ",0,0,10,セット,1,,440,40,400,364,,1,現金,",
             strHead & "11,売上,0,7,2," & REFILL & ",0,0,10,替芯,2,,110,20,200,182,,1,現金,",
-            strHead & "11,売上,0,7,2," & NOTE & ",0,0,10,ノート,1,,220,20,200,182,,1,現金,",
-            strHead & "12,売上,0,7,1," & NOTE & ",0,0,10,ノート,1,,220,0,220,200,,1,現金,"}
+            strHead & "11,売上,0,7,2," & NOTE & ",0,0,10,""ノート,A5"",1,,220,20,200,182,,1,現金,",
+            strHead & "12,売上,0,7,1," & NOTE & ",0,0,10,""ノート,A5"",1,,220,0,220,200,,1,現金,"}
         Dim enc As Text.Encoding = Text.Encoding.GetEncoding("Shift_JIS")
         For Each strFile As String In {Path.Combine(strDir, "C:", "MATE", "CSV", "MOTO20240501.CSV"), Path.Combine(strPickup, "URI20240501.CSV")}
             Assert.Equal(strExpected.OrderBy(Function(s) s), File.ReadAllLines(strFile, enc).OrderBy(Function(s) s))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Point records (61 with kind 2, the 101 records) of a slip are summed into its total: earned,
+    ''' used points, used amount, unit and amount into DATA7 to DATA11.
+    ''' </summary>
+    <Fact>
+    Public Sub PointRecordsOfASlipAreSummedIntoItsTotal()
+        Dim objDB = SeedMasters()
+        Dim strDir As String = MakeProgramDir()
+        Dim fncPoint = Function(intAmount As Integer, intUnit As Integer, intUsed As Integer, intEarned As Integer, intUsedAmount As Integer) _
+            UriLine("61", 2, 4, "1", 6, 3, "2", 9, 4, "31", 17, 9, intAmount, 26, 7, intUnit, 33, 9, intUsed, 42, 9, intEarned, 51, 9, intUsedAmount, _
+                    60, 6, "240501", 66, 6, "102030", 72, 5, "7", 85, 2, "01", 103, 1, "2", 110, 2, "01")
+        PutHandyFile(strDir, "0001002_a_Uri.dat", Line60(31, 1, NOTE, 1, 220), fncPoint(15, 0, 0, 2, 0), fncPoint(5, 0, 10, 0, 10), Line61(31, 220, 20))
+
+        RunProgram(strDir, "/auto=1")
+
+        Assert.Equal("2/10/10/0/20", Scalar(objDB, "SELECT DATA7 || '/' || DATA8 || '/' || DATA9 || '/' || DATA10 || '/' || DATA11 FROM URTZT WHERE KAISYA = 1 AND DENP = 31 AND DKUBN = 0"))
+        Assert.Equal(2L, Scalar(objDB, "SELECT count(*) FROM URTZT WHERE KAISYA = 1 AND DENP = 31 AND DKUBN = 101"))
+    End Sub
+
+    ''' <summary>
+    ''' XmlMATE 2 looks up color and size names for each line; a line is still judged by its product
+    ''' lookup: a product without a size name is fine, an unknown product is reported.
+    ''' </summary>
+    <Fact>
+    Public Sub LinesAreJudgedByTheirProductLookupNotByTheirSizeName()
+        Dim objDB = SeedMasters()
+        Exec(objDB, "UPDATE SYOHN SET SIZENO = 5 WHERE KAISYA = 1 AND CD = " & PEN)
+        Exec(objDB, "INSERT INTO SNAME (KAISYA, MAIN, SUB, NM) VALUES (1, 6, 0, 'フリー')")
+        Dim strDir As String = MakeProgramDir()
+        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
+        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+        PutHandyFile(strDir, "0001002_a_Uri.dat", Line60(41, 1, PEN, 1, 330), Line60(41, 2, 4999999999999, 1, 110), Line61(41, 440, 40))
+
+        RunProgram(strDir, "/auto=1")
+
+        Dim strErrors As String() = ReadLog(strDir).Split({vbCrLf, vbLf}, StringSplitOptions.None).Where(Function(s) s.Contains("商品ｺｰﾄﾞ 又は 部門ｺｰﾄﾞ 無し")).ToArray()
+        Assert.Contains("JAN=4999999999999", strErrors.Single())
     End Sub
 
     ''' <summary>
