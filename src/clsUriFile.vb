@@ -240,7 +240,7 @@ Public Class clsUriFile
                 End If
 
                 ' A field holding a comma, quote or line break is quoted, its quotes doubled.
-                lstCsv.Add(String.Join(",", line.Select(Function(v) If(Convert.ToString(v).IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0, Convert.ToString(v), """" & Convert.ToString(v).Replace("""", """""") & """"))))
+                lstCsv.Add(String.Join(",", line.Select(Function(v) Convert.ToString(v)).Select(Function(f) If(f.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0, f, """" & f.Replace("""", """""") & """"))))
 
                 ' AppendAllLines creates the file when it does not exist yet, so the first export
                 ' of a day needs no overwrite.
