@@ -219,8 +219,7 @@ Public Class HtJobTests
         Exec(objDB, "INSERT INTO HACY (KAISYA, TENPO, KUBN, SIIRE, S_DATE, DENP, GYO, JAN, KOSU, SIKOSU, DELDATE, TAXKUBN, DKIN, DKINS, UKIN, UKINS) VALUES " & _
                     "(1, 1, 1, 300, 20260101, 55, 1, " & JAN_A & ", 5, 0, 0, 1, 90, 99, 190, 209), (1, 1, 1, 300, 20260101, 55, 2, " & JAN_B & ", 2, 0, 0, 1, 40, 44, 70, 77)")
         Dim strDir As String = MakeProgramDir()
-        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
-        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+        UseMate2(strDir)
         Dim fncLine = Function(strJan As String, strQty As String) HtLine("21", "1", "1", "1001", strJan, strQty, Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1")
         PutHandyFile(strDir, "0001001_HT.dat", fncLine(JAN_A, "4"), fncLine(JAN_B, "2"))
         RunProgram(strDir, "/auto=1")
@@ -259,8 +258,7 @@ Public Class HtJobTests
         objDB = fncSeed()
         Exec(objDB, "INSERT INTO SNAME (KAISYA, MAIN, SUB, VALUE1) VALUES (1, 999, 95, 1)")
         strDir = MakeProgramDir()
-        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
-        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+        UseMate2(strDir)
         PutHandyFile(strDir, "0001001_HT.dat", HtLine("21", "1", "1", "1001", JAN_SET2, "1", Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1"), _
                                               HtLine("50", "1", "1", "1002", JAN_SET2, "1", Today.ToString("yyMMdd"), "093100", "7", "300", "0", "0", "0", "0", "1"))
         RunProgram(strDir, "/auto=1")

@@ -37,6 +37,12 @@ Public Module ProgramRun
         End Using
     End Sub
 
+    ''' <summary>Sets XmlMATE 2 in the program copy's INI\CommDB.xml.</summary>
+    Public Sub UseMate2(ByVal strDir As String)
+        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
+        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+    End Sub
+
     ''' <summary>An HT line: each field padded (numbers with leading zeros, text with trailing spaces) to its width.</summary>
     Public Function HtLine(ByVal ParamArray strFields() As String) As String
         Dim sb As New Text.StringBuilder

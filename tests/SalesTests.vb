@@ -185,8 +185,7 @@ Public Class SalesTests
         Exec(objDB, "UPDATE SYOHN SET SIZENO = 5 WHERE KAISYA = 1 AND CD = " & PEN)
         Exec(objDB, "INSERT INTO SNAME (KAISYA, MAIN, SUB, NM) VALUES (1, 6, 0, 'フリー')")
         Dim strDir As String = MakeProgramDir()
-        Dim strIni As String = Path.Combine(strDir, "INI", "CommDB.xml")
-        File.WriteAllText(strIni, File.ReadAllText(strIni).Replace("<XmlMATE>1</XmlMATE>", "<XmlMATE>2</XmlMATE>"))
+        UseMate2(strDir)
         PutHandyFile(strDir, "0001002_a_Uri.dat", Line60(41, 1, PEN, 1, 330), Line60(41, 2, 4999999999999, 1, 110), Line61(41, 440, 40))
 
         RunProgram(strDir, "/auto=1")
