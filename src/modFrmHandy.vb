@@ -234,7 +234,7 @@ Module modFrmHandy
         D = 3
     End Enum
     ''' <summary>
-    ''' One accumulated amount per tax rate; a rate of 0 marks an unused slot.
+    ''' One accumulated amount per tax rate; a rate and an amount of 0 mark an unused slot.
     ''' </summary>
     Public Structure RatePrice
         Public decTaxRate As Decimal
@@ -1001,7 +1001,7 @@ Module modFrmHandy
         End If
     End Function
     ''' <summary>
-    ''' Adds the line's decDKEI into the first slot that is empty (rate 0) or already holds the
+    ''' Adds the line's decDKEI into the first slot that is empty (both 0) or already holds the
     ''' line's rate. Slots fill in order, so each rate occupies one slot. The caller sizes the
     ''' array; once every slot holds another rate, the amount is not added anywhere.
     ''' </summary>
@@ -1013,7 +1013,7 @@ Module modFrmHandy
         For i = 0 To udtRatePrice.Length - 1
             ' Example: slots {10, 1000}, {0, 0} and a line at rate 8 with decDKEI 500 turn slot 1
             ' into {8, 500}. A second line at rate 10 adds to slot 0.
-            If udtRatePrice(i).decTaxRate = 0 Or _
+            If (udtRatePrice(i).decTaxRate = 0 And udtRatePrice(i).decPrice = 0) Or _
                udtRatePrice(i).decTaxRate = udtM.decTAXRATE_D _
             Then
                 udtRatePrice(i).decTaxRate = udtM.decTAXRATE_D
@@ -1034,8 +1034,9 @@ Module modFrmHandy
         Get合計税込額 = 0
         Dim i As Integer
         For i = 0 To udtRatePrice.Length - 1
-            ' Slots with rate 0 are skipped, so empty slots and any zero-rate amounts add nothing.
-            If udtRatePrice(i).decTaxRate > 0 Then
+            ' A zero-rate slot adds its amount untaxed and an empty one adds nothing, so the sum
+            ' less the taxable base is the tax.
+            If udtRatePrice(i).decTaxRate >= 0 Then
                 Get合計税込額 += gobj共通TAX.GetPriceWithTax(udtRatePrice(i).decPrice, udtRatePrice(i).decTaxRate, 0, intTAXCOMP)
             End If
         Next i

@@ -59,6 +59,7 @@ Module mod売上HT
                         strMsg = "■異常売上ﾃﾞｰﾀ。１行の桁数が不正、  桁数=" & lngByteCount.ToString & "  ﾌｧｲﾙ名=" & strBaseName
                         Write_Log("Syori_UriageHT", strMsg)
                         frmHandy.lblResultMsg.Text = strMsg
+                        sr.Close()
                         Call subMoveToBackDir(strFileName, True)
 
                         gobjHandy.gudtData.intRESULT = 3

@@ -508,7 +508,7 @@ Module mod売上共通
         decSabunZR = 0
         decSabunZRS = 0
         decMAXBara = 0
-        intMaxNO = 0
+        intMaxNO = intAddCnt
         ' Only the rows added for this set are touched, from intAddCnt onward. Rows that earlier
         ' sets put in the shared list keep their values.
         For i = intAddCnt To lstBara.Count - 1
@@ -532,15 +532,15 @@ Module mod売上共通
                 decSabunZRS = decSabunZRS + udtMBara.decNEBKS
             End If
             lstBara(i) = udtMBara
-            ' The remainder row is the first one with the strictly largest tax-included amount.
-            ' That same row takes both the tax-excluded and the tax-included remainders.
+            ' The remainder row is this set's first one with the strictly largest tax-included
+            ' amount above 0, else its first row (a return). That same row takes both remainders.
             If decMAXBara < udtMBara.decURKES Then
                 decMAXBara = udtMBara.decURKES
                 intMaxNO = i
             End If
         Next
         ' 差額を値引額に加算する
-        If decSabunZR <> decSumZR Then
+        If decSabunZR <> decSumZR AndAlso lstBara.Count > intAddCnt Then
             ' Adds the leftover from rounding the shares to the row chosen above, so the
             ' components' discounts add up exactly to the difference. In the example, that row's
             ' 49 becomes 51.
@@ -551,7 +551,7 @@ Module mod売上共通
         End If
 
         ' 差額を値引額に加算する
-        If decSabunZRS <> decSumZRS Then
+        If decSabunZRS <> decSumZRS AndAlso lstBara.Count > intAddCnt Then
             udtMBara = lstBara(intMaxNO)
             udtMBara.decNEBKS = udtMBara.decNEBKS + (decSumZRS - decSabunZRS)
             udtMBara.decURKES = udtMBara.decURKES - (decSumZRS - decSabunZRS)

@@ -236,6 +236,23 @@ Public Class HtJobTests
     End Sub
 
     ''' <summary>
+    ''' XmlMATE 1 purchases of a supplier with external tax (TAXKUBN 1): of product A (100) at a tax code
+    ''' of 0 % and B (50) at 10 %, only B is taxed, whichever comes first in the slip.
+    ''' </summary>
+    <Fact>
+    Public Sub PurchaseSlipTaxesOnlyItsLinesAtARateAboveZero()
+        Dim objDB = Seed()
+        Exec(objDB, "UPDATE SIIRE SET TAXKUBN = 1 WHERE KAISYA = 1")
+        Exec(objDB, "DELETE FROM TAXMF WHERE TAXNO IN (741, 742)")
+        Exec(objDB, "INSERT INTO TAXMF (TAXNO, SDATE, RITU) VALUES (741, 20000101, 0), (742, 20000101, 10)")
+        Exec(objDB, "UPDATE SYOHN SET SIRTAX = 0, TAXNO_D = 741 WHERE KAISYA = 1 AND CD = " & JAN_A)
+        Exec(objDB, "UPDATE SYOHN SET SIRTAX = 0, TAXNO_D = 742 WHERE KAISYA = 1 AND CD = " & JAN_B)
+        Dim fncLine = Function(strDenp As String, strJan As String) HtLine("21", "1", "1", strDenp, strJan, "1", Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1")
+        RunHt(Nothing, Nothing, fncLine("1001", JAN_A), fncLine("1001", JAN_B), fncLine("1002", JAN_B), fncLine("1002", JAN_A))
+        Assert.Equal({"1001|5", "1002|5"}, Rows(objDB, "SELECT DENP, TAXKIN FROM SITZT WHERE KAISYA = 1 ORDER BY DENP"))
+    End Sub
+
+    ''' <summary>
     ''' A set whose part is in no product master: stocktake keeps the set as a plain line, transfer,
     ''' disposal, and the MATE 2 purchase (option 95) and return report it as バラ商品未登録; no line of
     ''' the missing part is written.

@@ -8,12 +8,13 @@ Public Class SalesTests
 
     Private Const PEN As Long = 4900000000011, SETITEM As Long = 4900000000028, REFILL As Long = 4900000000035, NOTE As Long = 4900000000042
 
-    ''' <summary>A sales line of 113 characters: zeros, with each (position, width, value) put in (digits padded with zeros).</summary>
+    ''' <summary>A sales line of 113 characters: zeros, with each (position, width, value) put in (digits padded with zeros after any minus sign).</summary>
     Private Function UriLine(ByVal strKind As String, ByVal ParamArray objFields() As Object) As String
         Dim chrs As Char() = (strKind & New String("0"c, 111)).ToCharArray()
         For i As Integer = 0 To objFields.Length - 1 Step 3
             Dim strValue As String = CStr(objFields(i + 2))
             If strValue.All(Function(c) Char.IsDigit(c)) Then strValue = strValue.PadLeft(CInt(objFields(i + 1)), "0"c)
+            If strValue.StartsWith("-") Then strValue = "-" & strValue.Substring(1).PadLeft(CInt(objFields(i + 1)) - 1, "0"c)
             strValue.CopyTo(0, chrs, CInt(objFields(i)), strValue.Length)
         Next
         Return New String(chrs)
@@ -154,6 +155,27 @@ Public Class SalesTests
         For Each strFile As String In {Path.Combine(strDir, "C:", "MATE", "CSV", "MOTO20240501.CSV"), Path.Combine(strPickup, "URI20240501.CSV")}
             Assert.Equal(strExpected.OrderBy(Function(s) s), File.ReadAllLines(strFile, enc).OrderBy(Function(s) s))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' A set's rounding remainder goes to its own first part when every part is negative (a return of
+    ''' two sets), and a set whose first part is in no master is reported while its slip is stored.
+    ''' </summary>
+    <Fact>
+    Public Sub EachReturnedSetTakesItsOwnRemainderAndASetWithoutItsFirstPartIsReported()
+        Dim objDB = SeedMasters()
+        Exec(objDB, "INSERT INTO SYOHN (KAISYA, TENPO, CD, NM, BUMON, SETKUB, URITAX, SIRTAX, UKIN, UKINS) VALUES (1, 1, 4900000000059, 'セット2', 10, 1, 1, 1, 400, 440)")
+        Exec(objDB, "INSERT INTO SETMF (KAISYA, TENPO, CD, GYO, JAN, KOSU, UKIN, UKINS) VALUES (1, 1, 4900000000059, 1, 4999999999999, 1, 200, 220), (1, 1, 4900000000059, 2, " & NOTE & ", 1, 200, 220)")
+        Dim strDir As String = MakeProgramDir()
+        PutHandyFile(strDir, "0001002_a_Uri.dat", Line60(51, 1, SETITEM, -1, -440, -39), Line60(51, 2, SETITEM, -1, -440, -39), Line61(51, -802, -72), _
+                     Line60(52, 1, 4900000000059, 1, 440, 40), Line61(52, 400, 36))
+
+        RunProgram(strDir, "/auto=1")
+
+        ' Each set: -39 spread as -20 and -20 over its parts of -220, the remainder 1 on its refills.
+        Assert.Equal("1/1/-201|1/2/-200|2/1/-201|2/2/-200", Scalar(objDB, "SELECT string_agg(GYO || '/' || BGYO || '/' || URKES, '|' ORDER BY GYO, BGYO) FROM URTZM WHERE KAISYA = 1 AND DENP = 51 AND BGYO > 0"))
+        Assert.Equal(1L, Scalar(objDB, "SELECT count(*) FROM URTZM WHERE KAISYA = 1 AND DENP = 52"))
+        Assert.Contains("バラ商品情報 無し。　 JAN=4900000000059", ReadLog(strDir))
     End Sub
 
     ''' <summary>
