@@ -32,9 +32,9 @@ Public Class HtJobTests
         Return objDB
     End Function
 
-    ''' <summary>An HT line of store 1, terminal 1, staff 7, dated today.</summary>
-    Private Function Ht(ByVal strKind As String, ByVal strHanyou As String, ByVal strJan As String, ByVal strQty As String, Optional ByVal strTime As String = "093000") As String
-        Return HtLine(strKind, "1", "1", strHanyou, strJan, strQty, Today.ToString("yyMMdd"), strTime, "7", "0", "0", "0", "0", "0", "1")
+    ''' <summary>An HT line of store 1, terminal 1, staff 7, dated today (of supplier strSiire).</summary>
+    Private Function Ht(ByVal strKind As String, ByVal strHanyou As String, ByVal strJan As String, ByVal strQty As String, Optional ByVal strTime As String = "093000", Optional ByVal strSiire As String = "0") As String
+        Return HtLine(strKind, "1", "1", strHanyou, strJan, strQty, Today.ToString("yyMMdd"), strTime, "7", strSiire, "0", "0", "0", "0", "1")
     End Function
 
     ''' <summary>A program copy (Handy_B.xml setting changed when given), the file put in, one auto run.</summary>
@@ -220,7 +220,7 @@ Public Class HtJobTests
                     "(1, 1, 1, 300, 20260101, 55, 1, " & JAN_A & ", 5, 0, 0, 1, 90, 99, 190, 209), (1, 1, 1, 300, 20260101, 55, 2, " & JAN_B & ", 2, 0, 0, 1, 40, 44, 70, 77)")
         Dim strDir As String = MakeProgramDir()
         UseMate2(strDir)
-        Dim fncLine = Function(strJan As String, strQty As String) HtLine("21", "1", "1", "1001", strJan, strQty, Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1")
+        Dim fncLine = Function(strJan As String, strQty As String) Ht("21", "1001", strJan, strQty, strSiire:="300")
         PutHandyFile(strDir, "0001001_HT.dat", fncLine(JAN_A, "4"), fncLine(JAN_B, "2"))
         RunProgram(strDir, "/auto=1")
         Assert.Equal({JAN_A & "|4|90|190", JAN_B & "|2|40|70"}, Rows(objDB, "SELECT JAN, KOSU, DKIN, UKIN FROM SITZM WHERE KAISYA = 1 AND SIIRE = 300 AND DENP = 1001 ORDER BY GYO"))
@@ -247,7 +247,7 @@ Public Class HtJobTests
         Exec(objDB, "INSERT INTO TAXMF (TAXNO, SDATE, RITU) VALUES (741, 20000101, 0), (742, 20000101, 10)")
         Exec(objDB, "UPDATE SYOHN SET SIRTAX = 0, TAXNO_D = 741 WHERE KAISYA = 1 AND CD = " & JAN_A)
         Exec(objDB, "UPDATE SYOHN SET SIRTAX = 0, TAXNO_D = 742 WHERE KAISYA = 1 AND CD = " & JAN_B)
-        Dim fncLine = Function(strDenp As String, strJan As String) HtLine("21", "1", "1", strDenp, strJan, "1", Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1")
+        Dim fncLine = Function(strDenp As String, strJan As String) Ht("21", strDenp, strJan, "1", strSiire:="300")
         RunHt(Nothing, Nothing, fncLine("1001", JAN_A), fncLine("1001", JAN_B), fncLine("1002", JAN_B), fncLine("1002", JAN_A))
         Assert.Equal({"1001|5", "1002|5"}, Rows(objDB, "SELECT DENP, TAXKIN FROM SITZT WHERE KAISYA = 1 ORDER BY DENP"))
     End Sub
@@ -276,8 +276,7 @@ Public Class HtJobTests
         Exec(objDB, "INSERT INTO SNAME (KAISYA, MAIN, SUB, VALUE1) VALUES (1, 999, 95, 1)")
         strDir = MakeProgramDir()
         UseMate2(strDir)
-        PutHandyFile(strDir, "0001001_HT.dat", HtLine("21", "1", "1", "1001", JAN_SET2, "1", Today.ToString("yyMMdd"), "093000", "7", "300", "0", "0", "0", "0", "1"), _
-                                              HtLine("50", "1", "1", "1002", JAN_SET2, "1", Today.ToString("yyMMdd"), "093100", "7", "300", "0", "0", "0", "0", "1"))
+        PutHandyFile(strDir, "0001001_HT.dat", Ht("21", "1001", JAN_SET2, "1", "093000", "300"), Ht("50", "1002", JAN_SET2, "1", "093100", "300"))
         RunProgram(strDir, "/auto=1")
         Assert.Equal(0L, Scalar(objDB, "SELECT count(*) FROM SITZM WHERE KAISYA = 1 AND JAN = " & JAN_NONE))
         Assert.Equal(2, ErrLines(strDir).Count(Function(s) s.Contains("　／バラ商品未登録")))
