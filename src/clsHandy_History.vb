@@ -43,7 +43,7 @@ Public Class clsHandy_History
             intMAESABA_M = 0
             intMAESABA_D = 0
             intETC = 0
-            intRESULT = 0
+            intRESULT = Result.NON
             strMemo = " "
             intSETDATE = 0
             intSETTIME = 0

@@ -615,7 +615,7 @@ Public Class frmHandy
         ' Any invalid or failed line marks the history result as 2 and the list status as △.
         If mint内容不正件数 > 0 Or gint書込失敗件数 > 0 Then
             status = "△"
-            gobjHandy.gudtData.intRESULT = 2
+            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
         End If
 
         If pnlGrid.Visible = True Then
@@ -1800,7 +1800,7 @@ Public Class frmHandy
         strSocFile = ""
 
         For Each strFileName In My.Computer.FileSystem.GetFiles(strDir, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, strFileType)
-            gobjHandy.gudtData.intRESULT = 0
+            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.NON
             If strFileType = "TABURIA*.csv" Then
                 strSocFile = ReMakeRecvFile_CSV(strFileName, strFileType.ToUpper)
             Else
@@ -1844,8 +1844,8 @@ Public Class frmHandy
                         Syori_HTdat(strSocFile)
                 End Select
                 ' Handlers that leave intRESULT at 0 are recorded as 1.
-                If gobjHandy.gudtData.intRESULT = 0 Then
-                    gobjHandy.gudtData.intRESULT = 1
+                If gobjHandy.gudtData.intRESULT = clsHandy_History.Result.NON Then
+                    gobjHandy.gudtData.intRESULT = clsHandy_History.Result.SUCCESS
                 End If
                 If gblnAuto Then
                     If gobjHandy.Insert() <> 1 Then
@@ -2049,7 +2049,7 @@ Public Class frmHandy
                 ' An empty file is moved to the backup folder and recorded with result 3.
                 subMoveToBackDir(strSocFile, True)
                 Write_Log("ReMakeRecvFile", "▲ﾌｧｲﾙｻｲｽﾞ = 0  FileName=" & strSocFile)
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = "ﾌｧｲﾙｻｲｽﾞ ｾﾞﾛ"
                 If gblnAuto Then
                     If gobjHandy.Insert() <> 1 Then
@@ -2070,7 +2070,7 @@ Public Class frmHandy
                 Write_Log("ReMakeRecvFile", "■Failure  FileName=" + strSocFile + "  " + ex.Message)
                 subMoveToBackDir(strSocFile, True)
                 Call MyMsgBox(ex.Message, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = ex.Message
                 If gblnAuto Then
                     If gobjHandy.Insert() <> 1 Then
@@ -2091,7 +2091,7 @@ Err_Message:
         lblResultMsg.Text = strMsg
         subMoveToBackDir(strSocFile, True)
         Call MyMsgBox("■異常ﾃﾞｰﾀ。１行の桁数不正", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-        gobjHandy.gudtData.intRESULT = 3
+        gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
         gobjHandy.gudtData.strMemo = "1行の桁数不正"
         If gblnAuto Then
             If gobjHandy.Insert() <> 1 Then
@@ -2183,7 +2183,7 @@ Err_Message:
             Else
                 subMoveToBackDir(strSocFile, True)
                 Write_Log("ReMakeRecvFile", "▲ﾌｧｲﾙｻｲｽﾞ = 0  FileName=" & strSocFile)
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = "ﾌｧｲﾙｻｲｽﾞ ｾﾞﾛ"
                 If gblnAuto Then
                     If gobjHandy.Insert() <> 1 Then
@@ -2202,7 +2202,7 @@ Err_Message:
                 Write_Log("ReMakeRecvFile", "■Failure  FileName=" + strSocFile + "  " + ex.Message)
                 subMoveToBackDir(strSocFile, True)
                 Call MyMsgBox(ex.Message, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = ex.Message
                 If gblnAuto Then
                     If gobjHandy.Insert() <> 1 Then
@@ -2221,7 +2221,7 @@ Err_Message:
         lblResultMsg.Text = strMsg
         subMoveToBackDir(strSocFile, True)
         Call MyMsgBox("■異常ﾃﾞｰﾀ。１行の桁数不正", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-        gobjHandy.gudtData.intRESULT = 3
+        gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
         gobjHandy.gudtData.strMemo = "1行の桁数不正"
         If gblnAuto Then
             If gobjHandy.Insert() <> 1 Then

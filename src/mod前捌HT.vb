@@ -240,7 +240,7 @@ Module mod前捌
             '端末管理へ通知
             gobjHandy.gudtData.strMemo = strErrMsg
             ' Result 2 marks a data error and 3 an exception.
-            gobjHandy.gudtData.intRESULT = 2
+            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
             mlstM.Clear()
             mlstBara.Clear()
             strErrMsg = strErrMsg + "  ﾌｧｲﾙ名=" + strSjisName
@@ -260,7 +260,7 @@ Module mod前捌
             ' for a later run with no result code set.
             If objExcept.Message.IndexOf("別のプロセスで使用されているため") < 0 Then
                 Call subMoveToBackDir(strFileName, True)
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = objExcept.Message
             End If
         End Try

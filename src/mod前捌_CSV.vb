@@ -137,7 +137,7 @@ Module mod前捌_CSV
 exit_proc:
             '異常終了 HT：dataR.intRESULT=2  memo=エラーメッセージ　転送バックアップ行く
             gobjHandy.gudtData.strMemo = strERR_MSG
-            gobjHandy.gudtData.intRESULT = 2
+            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
             mlstM.Clear()
             mlstBara.Clear()
             strERR_MSG = strERR_MSG & "  ﾌｧｲﾙ名=" & strFILE_NM
@@ -154,7 +154,7 @@ exit_proc:
             If ex.Message.IndexOf("別のプロセスで使用されているため") < 0 Then
                 '別のプロセスで使われてなければバックアップDir移動
                 subMoveToBackDir(strFileName, True)
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = ex.Message
             End If
 

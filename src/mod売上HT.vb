@@ -62,7 +62,7 @@ Module mod売上HT
                         sr.Close()
                         Call subMoveToBackDir(strFileName, True)
 
-                        gobjHandy.gudtData.intRESULT = 3
+                        gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                         gobjHandy.gudtData.strMemo = "1行の桁数不正"
 
                         Exit Sub
@@ -98,7 +98,7 @@ Module mod売上HT
                             strMsg = "■異常売上ﾃﾞｰﾀ。合計行なしで異なる伝票番号の明細行となる、  伝票番号=" & strTempDenpyo & "  ﾌｧｲﾙ名=" & strBaseName
                             Write_Log("Syori_UriageHT", strMsg)
                             frmHandy.lblResultMsg.Text = strMsg
-                            gobjHandy.gudtData.intRESULT = 2
+                            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
                             gobjHandy.gudtData.strMemo = "合計行なしで異なる伝票番号"
 
                             Call fncCheckExistsInsert(strBaseName, mlstM, mlstBara, mlstT)
@@ -113,7 +113,7 @@ Module mod売上HT
                                     strMsg = "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。　" & " JAN=" & strFields(12) & "  部門番号=" & strFields(10) & "  伝票番号=" & strTempDenpyo & "  ﾌｧｲﾙ名=" & strBaseName
                                     Write_Log("Syori_UriageHT", strMsg)
                                     frmHandy.lblResultMsg.Text = strMsg
-                                    gobjHandy.gudtData.intRESULT = 2
+                                    gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
                                     gobjHandy.gudtData.strMemo = "バラ商品情報 無し"
                                 End If
                             End If
@@ -121,7 +121,7 @@ Module mod売上HT
                             strMsg = "■異常売上ﾃﾞｰﾀ。商品ｺｰﾄﾞ 又は 部門ｺｰﾄﾞ 無し。　" & " JAN=" & strFields(12) & "  部門番号=" & strFields(10) & "  伝票番号=" & strTempDenpyo & "  ﾌｧｲﾙ名=" & strBaseName
                             Write_Log("Syori_UriageHT", strMsg)
                             frmHandy.lblResultMsg.Text = strMsg
-                            gobjHandy.gudtData.intRESULT = 2
+                            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
                             gobjHandy.gudtData.strMemo = "商品/部門 ｺｰﾄﾞ無し"
                         End If
 
@@ -137,7 +137,7 @@ Module mod売上HT
                             strMsg = "■異常売上ﾃﾞｰﾀ。異なる伝票番号の合計行となる、  伝票番号=" & strTempDenpyo & "  ﾌｧｲﾙ名=" & strBaseName
                             Write_Log("Syori_UriageHT", strMsg)
                             frmHandy.lblResultMsg.Text = strMsg
-                            gobjHandy.gudtData.intRESULT = 2
+                            gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
                             gobjHandy.gudtData.strMemo = "明細と合計 伝票番号不一致"
                             '.Unit, CCD にて、同じ id_oyatg、id_kotus が存在すればDELETEする
                             Call fncCheckExistsInsert(strBaseName, mlstM, mlstBara, mlstT)
@@ -224,7 +224,7 @@ Module mod売上HT
             If ex.Message.IndexOf("別のプロセスで使用されているため") < 0 Then
                 Call subMoveToBackDir(strFileName, True)
 
-                gobjHandy.gudtData.intRESULT = 3
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FILE_ERR
                 gobjHandy.gudtData.strMemo = ex.Message
             End If
         End Try
@@ -238,7 +238,7 @@ Module mod売上HT
         End If
 
         'ハンディー管理テーブル（TBHD）ステータス変更（1=OK）
-        If gobjHandy.gudtData.intRESULT = 0 Then gobjHandy.gudtData.intRESULT = 1
+        If gobjHandy.gudtData.intRESULT = clsHandy_History.Result.NON Then gobjHandy.gudtData.intRESULT = clsHandy_History.Result.SUCCESS
 
     End Sub
 

@@ -846,14 +846,14 @@ Module mod売上共通
                     strLogAdd = strLogAdd & "    レジ番号=" & gobjURTZ.mudtKey.intREGNO.ToString
                     strLogAdd = strLogAdd & "    ﾌｧｲﾙ名=" & strFileForLog
                     ' Both a failed write and a failed check set the terminal result to 2.
-                    gobjHandy.gudtData.intRESULT = 2
+                    gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
                 End If
             Case Is < 0
                 strText = "■売上有無ﾁｪｯｸ 失敗。"
                 strLogAdd = "    伝票番号=" & gobjURTZ.mudtKey.intDENP.ToString
                 strLogAdd = strLogAdd & "    レジ番号=" & gobjURTZ.mudtKey.intREGNO.ToString
                 strLogAdd = strLogAdd & "    ﾌｧｲﾙ名=" & strFileForLog
-                gobjHandy.gudtData.intRESULT = 2
+                gobjHandy.gudtData.intRESULT = clsHandy_History.Result.FAILURE
             Case Else
                 ret = 0
                 strText = "▲売上 既に存在。"
