@@ -139,8 +139,8 @@ Public Class frmHandy
             System.IO.Directory.CreateDirectory(gstrDirHandy)
         End If
         ' Data_Bak and Log are created up front because later copies and logs write into them.
-        If Not System.IO.Directory.Exists(gstrDirHandy + "\Data_Bak") Then
-            System.IO.Directory.CreateDirectory(gstrDirHandy + "\Data_Bak")
+        If Not System.IO.Directory.Exists(gstrDirHandy + C_DIR_BACK) Then
+            System.IO.Directory.CreateDirectory(gstrDirHandy + C_DIR_BACK)
         End If
         If Not System.IO.Directory.Exists(gstrDirHandy + "\Log") Then
             System.IO.Directory.CreateDirectory(gstrDirHandy + "\Log")
@@ -633,19 +633,19 @@ Public Class frmHandy
 
         ' Only HtErr.dat is cleared per file, in subInitBefore_2. HtBaihen.dat and HtLabel.dat are
         ' cleared in subInitBefore once per run.
-        strFileName = Path.Combine(gstrDirHandy, "HtErr.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_HT_ERR)
         If My.Computer.FileSystem.FileExists(strFileName) Then
-            strBackUpFile = Path.Combine(gstrDirHandy + "\Data_Bak", "E" + rcvFileName)
+            strBackUpFile = Path.Combine(gstrDirHandy + C_DIR_BACK, "E" + rcvFileName)
             My.Computer.FileSystem.CopyFile(strFileName, strBackUpFile, True)
         End If
-        strFileName = Path.Combine(gstrDirHandy, "HtBaihen.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_BAIHEN)
         If My.Computer.FileSystem.FileExists(strFileName) Then
-            strBackUpFile = Path.Combine(gstrDirHandy + "\Data_Bak", "B" + rcvFileName)
+            strBackUpFile = Path.Combine(gstrDirHandy + C_DIR_BACK, "B" + rcvFileName)
             My.Computer.FileSystem.CopyFile(strFileName, strBackUpFile, True)
         End If
-        strFileName = Path.Combine(gstrDirHandy, "HtLabel.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_LABEL)
         If My.Computer.FileSystem.FileExists(strFileName) Then
-            strBackUpFile = Path.Combine(gstrDirHandy + "\Data_Bak", "L" + rcvFileName)
+            strBackUpFile = Path.Combine(gstrDirHandy + C_DIR_BACK, "L" + rcvFileName)
             My.Computer.FileSystem.CopyFile(strFileName, strBackUpFile, True)
         End If
     End Sub
@@ -693,11 +693,11 @@ Public Class frmHandy
 
         ' HtBaihen.dat and HtLabel.dat collect lines from every file in the run, so they are
         ' cleared only here.
-        strFileName = Path.Combine(gstrDirHandy, "HtBaihen.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_BAIHEN)
         If My.Computer.FileSystem.FileExists(strFileName) Then
             My.Computer.FileSystem.DeleteFile(strFileName)
         End If
-        strFileName = Path.Combine(gstrDirHandy, "HtLabel.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_LABEL)
         If My.Computer.FileSystem.FileExists(strFileName) Then
             My.Computer.FileSystem.DeleteFile(strFileName)
         End If
@@ -731,7 +731,7 @@ Public Class frmHandy
         Call subClear廃棄()
         Call subClear入出荷()
 
-        Dim strFile As String = Path.Combine(gstrDirHandy, "HtErr.dat")
+        Dim strFile As String = Path.Combine(gstrDirHandy, C_FILE_HT_ERR)
         If My.Computer.FileSystem.FileExists(strFile) Then
             My.Computer.FileSystem.DeleteFile(strFile)
         End If
@@ -1610,7 +1610,7 @@ Public Class frmHandy
         Dim strFileName As String
         Dim strMsg As String = ""
         Dim i As Integer
-        strFileName = Path.Combine(gstrDirHandy, "HtErr.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_HT_ERR)
         i = 0
 
         ' Only fields 0–9 (kind to 仕入先) go into the error line, followed by the message, store
@@ -1627,7 +1627,7 @@ Public Class frmHandy
         ' 売変ファイル
         Dim strFileName As String
         Dim strMsg As String
-        strFileName = Path.Combine(gstrDirHandy, "HtBaihen.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_BAIHEN)
         strMsg = fncMake1Line(strRowData)
         My.Computer.FileSystem.WriteAllText(strFileName, strMsg, True, Encoding.Default)     '日本語が無いが一貫性のために
     End Function
@@ -1636,7 +1636,7 @@ Public Class frmHandy
         ' ラベルファイル
         Dim strFileName As String
         Dim strMsg As String
-        strFileName = Path.Combine(gstrDirHandy, "HtLabel.dat")
+        strFileName = Path.Combine(gstrDirHandy, C_FILE_LABEL)
         strMsg = fncMake1Line(strRowData)
         My.Computer.FileSystem.WriteAllText(strFileName, strMsg, True, Encoding.Default)     '日本語が無いが一貫性のために
     End Function
@@ -2013,7 +2013,7 @@ Public Class frmHandy
                 strNowFile = fi.LastWriteTime.ToString("yyMMddHHmmss")
             End If
 
-            strNowFile2 = Path.Combine(gstrDirHandy + "\Data_Bak", strRecvFileHead(0) + strNowFile + ".dat")
+            strNowFile2 = Path.Combine(gstrDirHandy + C_DIR_BACK, strRecvFileHead(0) + strNowFile + ".dat")
             ' intErr holds the value from the last non-blank line, so a file ending in an already
             ' flagged line is not copied again. An existing copy is never overwritten.
             If Not System.IO.File.Exists(strNowFile2) And intErr = 0 Then
@@ -2022,10 +2022,10 @@ Public Class frmHandy
             ' Files from subfolders also get a copy in that subfolder's Data_Bak. The comparison
             ' is plain text, so the same folder written differently counts as another folder.
             If fi.Directory.ToString <> gstrDirHandy Then
-                If My.Computer.FileSystem.DirectoryExists(fi.Directory.ToString + "\Data_Bak") = False Then
-                    My.Computer.FileSystem.CreateDirectory(fi.Directory.ToString + "\Data_Bak")
+                If My.Computer.FileSystem.DirectoryExists(fi.Directory.ToString + C_DIR_BACK) = False Then
+                    My.Computer.FileSystem.CreateDirectory(fi.Directory.ToString + C_DIR_BACK)
                 End If
-                strNowFile2 = Path.Combine(fi.Directory.ToString + "\Data_Bak", strNowFile + strRecvFileHead)
+                strNowFile2 = Path.Combine(fi.Directory.ToString + C_DIR_BACK, strNowFile + strRecvFileHead)
                 My.Computer.FileSystem.CopyFile(strSocFile, strNowFile2, True)
             End If
 
@@ -2161,15 +2161,15 @@ Err_Message:
             End With
 
             ' CSV backups get the prefix M and keep .csv; an existing copy is kept.
-            strNowFile2 = Path.Combine(gstrDirHandy + "\Data_Bak", "M" + strNowFile + ".csv")
+            strNowFile2 = Path.Combine(gstrDirHandy + C_DIR_BACK, "M" + strNowFile + ".csv")
             If Not System.IO.File.Exists(strNowFile2) Then
                 My.Computer.FileSystem.CopyFile(strSocFile, strNowFile2)
             End If
             If fi.Directory.ToString <> gstrDirHandy Then
-                If My.Computer.FileSystem.DirectoryExists(fi.Directory.ToString + "\Data_Bak") = False Then
-                    My.Computer.FileSystem.CreateDirectory(fi.Directory.ToString + "\Data_Bak")
+                If My.Computer.FileSystem.DirectoryExists(fi.Directory.ToString + C_DIR_BACK) = False Then
+                    My.Computer.FileSystem.CreateDirectory(fi.Directory.ToString + C_DIR_BACK)
                 End If
-                strNowFile2 = Path.Combine(fi.Directory.ToString + "\Data_Bak", strNowFile + strRecvFileHead)
+                strNowFile2 = Path.Combine(fi.Directory.ToString + C_DIR_BACK, strNowFile + strRecvFileHead)
                 My.Computer.FileSystem.CopyFile(strSocFile, strNowFile2, True)
             End If
 
@@ -2277,7 +2277,7 @@ Err_Message:
             My.Computer.FileSystem.DeleteFile(strFileName)
             Dim strBackUpFile As String
             Dim strOldFile As String = My.Computer.FileSystem.GetFileInfo(strFileName).Name
-            strBackUpFile = Path.Combine(gstrDirHandy + "\Data_Bak", "Sort" + strOldFile)
+            strBackUpFile = Path.Combine(gstrDirHandy + C_DIR_BACK, "Sort" + strOldFile)
             ' ※上書きコピーされる
             My.Computer.FileSystem.CopyFile(strSorted, strBackUpFile, True)
             My.Computer.FileSystem.RenameFile(strSorted, strOldFile)

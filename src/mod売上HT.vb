@@ -86,7 +86,7 @@ Module mod売上HT
                         strMK = "0"
                     End If
 
-                    If strSyubetu = "60" Then        '売上明細 
+                    If strSyubetu = C_URIAGE_MEISAI Then        '売上明細 
                         gint対象件数_売上 += 1
 
                         Call fncSetFieldMeisai(strLine, strFields)
@@ -132,7 +132,7 @@ Module mod売上HT
                         strMK = "0"
                     End If      '60 From
 
-                    If strSyubetu = "61" Then        '売上合計 
+                    If strSyubetu = C_URIAGE_GOUKEI Then        '売上合計 
                         If bln合計 AndAlso strTempDenpyo <> strLine.Substring(9, 4) Then
                             strMsg = "■異常売上ﾃﾞｰﾀ。異なる伝票番号の合計行となる、  伝票番号=" & strTempDenpyo & "  ﾌｧｲﾙ名=" & strBaseName
                             Write_Log("Syori_UriageHT", strMsg)
@@ -817,7 +817,7 @@ Module mod売上HT
 
     Sub subMoveToBackDir(ByVal strFileName As String, Optional ByVal blnErr As Boolean = False)
         Dim fi As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(strFileName)
-        Dim strBakDir As String = fi.DirectoryName & "\Data_Bak"
+        Dim strBakDir As String = fi.DirectoryName & C_DIR_BACK
 
         If My.Computer.FileSystem.DirectoryExists(strBakDir) = False Then My.Computer.FileSystem.CreateDirectory(strBakDir)
 
