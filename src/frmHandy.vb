@@ -2552,9 +2552,9 @@ Err_Message:
                     If gintPackType = 1 Then
                         decRow計 = 0
                         If CDec(dr("KOSU")) > 0 Then
-                            decRow計 = CDec(1)
+                            decRow計 = 1
                         ElseIf CDec(dr("KOSU")) < 0 Then
-                            decRow計 = CDec(-1)
+                            decRow計 = -1
                         End If
                     End If
 

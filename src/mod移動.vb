@@ -48,7 +48,7 @@ Module mod移動
 		' next four the location code, e.g. "00120034" gives 12 and 34.
 		int移動店コード = CInt(strRowData(3).Substring(0, 4))
 		int場所コード = CInt(strRowData(3).Substring(4, 4))
-		If strRowData(0) = CStr(40) Then
+		If strRowData(0) = "40" Then
 			int区分 = 1
 		Else
 			int区分 = 1
