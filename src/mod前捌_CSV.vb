@@ -163,15 +163,14 @@ exit_proc:
     End Sub
 
     ''' <summary>
-    ''' Builds one detail line. 数量 goes into dblTANKA and 売価 into dblURKAZU, and line amounts are
-    ''' unit amounts times that quantity. Example: 売価 198, 値引額 20, 数量 3, 割引率 10 with truncation give
-    ''' line total 594, discounts 60 + 57 = 117, unit price 159 and net line total 477. Returns ""
+    ''' Builds one detail line. Line amounts are unit amounts times the quantity. Example: 売価 198,
+    ''' 値引額 20, 数量 3, 割引率 10 with truncation give line total 594, discounts 60 + 57 = 117, unit price 159 and net line total 477. Returns ""
     ''' on success, else a message; a conversion failure returns the exception message.
     ''' </summary>
     Private Function Set前捌明細_CSV(strItem() As String, ByVal mlstM As List(Of clsHold.Data_M)) As String
         Dim udtM As clsHold.Data_M
-        Dim dblTANKA As Decimal
         Dim dblURKAZU As Decimal
+        Dim dblTANKA As Decimal
         Dim intNEBIKI_HASU As Integer
         Dim intURKEI As Integer
         Dim intNEWARIBIKI As Integer
@@ -188,20 +187,20 @@ exit_proc:
             intNEWARIBIKI = 0
 
 
-            dblTANKA = CType(strItem(CSVFldNum.数量), Decimal)
+            dblURKAZU = CType(strItem(CSVFldNum.数量), Decimal)
             dblWARIBI_KIN = 0
             dblNEBIKI_KIN = 0
-            dblURKAZU = 0
+            dblTANKA = 0
             udtM = New clsHold.Data_M
             intNEBIKI_HASU = 0
 
             ' Price and discount must be whole numbers; CInt rounds a fraction half to even.
-            dblURKAZU = CInt(strItem(CSVFldNum.売価))
+            dblTANKA = CInt(strItem(CSVFldNum.売価))
             dblNEBIKI_KIN = CInt(strItem(CSVFldNum.値引額))
-            dblWARIBI_KIN = dblURKAZU - dblNEBIKI_KIN
+            dblWARIBI_KIN = dblTANKA - dblNEBIKI_KIN
             ' With a fractional quantity, CInt rounds the product half to even.
-            intURKEI = CInt(dblURKAZU * dblTANKA)
-            intNEWARIBIKI = CInt(dblNEBIKI_KIN * dblTANKA)
+            intURKEI = CInt(dblTANKA * dblURKAZU)
+            intNEWARIBIKI = CInt(dblNEBIKI_KIN * dblURKAZU)
 
             With udtM
                 .udtKey.intKAISYA = gintNowKaisya
@@ -271,9 +270,9 @@ exit_proc:
                 mintMateTaxHasu = intNEBIKI_HASU
                 .decUKIN = gobjSYOHN.mudtSYOHN(0).mdecUKIN
                 .decUKINS = gobjSYOHN.mudtSYOHN(0).mdecUKINS
-                .decURKIN_N = dblURKAZU
-                .decURKIN = dblURKAZU
-                .decURKINS = dblURKAZU
+                .decURKIN_N = dblTANKA
+                .decURKIN = dblTANKA
+                .decURKINS = dblTANKA
                 ' With intTAX_KUBN 1 the file price is taken as tax-inclusive and the net is
                 ' derived; with 0 the file price is the net and the inclusive price is derived.
                 ' Any other value keeps both equal, so the tax is 0.
@@ -287,7 +286,7 @@ exit_proc:
 
                 .intNEBIKI_HASU = MyLib.Tool.TrimCInt(strItem(CSVFldNum.値引端数), "/: ,")
                 .intWARI_RITU = CType(strItem(CSVFldNum.割引率), Integer)
-                Dim decWaribikiKING As Decimal = (dblURKAZU * .intWARI_RITU) / 100
+                Dim decWaribikiKING As Decimal = (dblTANKA * .intWARI_RITU) / 100
                 ' This uses the discount rounding code from the file, not the mapping above: 1
                 ' ceiling, 2 truncate, else Math.Round, which rounds half to even (12.5 gives 12).
                 ' At 198 and 10%, 19.8 becomes 20, 19 or 20.
@@ -300,7 +299,7 @@ exit_proc:
                         decWaribikiKING = Math.Round(decWaribikiKING)
                 End Select
                 ' Rounded per unit before multiplying, so 3 units at 19.8 give 60 or 57, never 59.
-                Dim intWARIBIKI_SUB As Integer = CInt(decWaribikiKING * dblTANKA) '行毎の割引額
+                Dim intWARIBIKI_SUB As Integer = CInt(decWaribikiKING * dblURKAZU) '行毎の割引額
 
 
                 .intWARIBI_KIN = CInt(decWaribikiKING)
