@@ -164,8 +164,9 @@ exit_proc:
 
     ''' <summary>
     ''' Builds one detail line. Line amounts are unit amounts times the quantity. Example: 売価 198,
-    ''' 値引額 20, 数量 3, 割引率 10 with truncation give line total 594, discounts 60 + 57 = 117, unit price 159 and net line total 477. Returns ""
-    ''' on success, else a message; a conversion failure returns the exception message.
+    ''' 値引額 20, 数量 3, 割引率 10 with truncation give line total 594, discounts 60 + 57 = 117,
+    ''' unit price 159 and net line total 477. Returns "" on success, else a message; a conversion
+    ''' failure returns the exception message.
     ''' </summary>
     Private Function Set前捌明細_CSV(strItem() As String, ByVal mlstM As List(Of clsHold.Data_M)) As String
         Dim udtM As clsHold.Data_M
